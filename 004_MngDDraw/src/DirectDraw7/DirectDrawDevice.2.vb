@@ -1,0 +1,280 @@
+Imports MngDDraw.DirectDraw
+Imports MngDDraw.DirectDraw.API
+
+Namespace DirectDraw7
+
+
+''' <summary>
+''' Wraps one IDirectDrawPalette for a DirectDrawDevice. Every constructor adds this wrapper to the
+''' device's PaletteListM, and Dispose takes it out again before releasing the interface.
+''' </summary>
+<DebuggerStepThrough()> Public Class DirectDrawPalette
+    Implements IDisposable
+
+#Region "内部設定"
+    ''' <summary>
+    ''' 親DirectDrawDeviceインスタンス
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private DD As DirectDrawDevice
+    ''' <summary>
+    ''' コンポーネント本体
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private DDPal As IDirectDrawPalette
+    ''' <summary>
+    ''' Number of palette entries, set from the caps by GetPalLen. It stays 0 when the caps are not
+    ''' one of the four recognised values.
+    ''' </summary>
+    Private PalLen As Integer = 0
+#End Region
+
+
+#Region "破棄メソッド"
+    Private disposedValue As Boolean = False        ' 重複する呼び出しを検出するには
+
+    Public ReadOnly Property Disposed() As Boolean
+        Get
+            Return disposedValue
+        End Get
+    End Property
+
+    ' IDisposable
+    Protected Overridable Sub Dispose(ByVal disposing As Boolean)
+        ' Any error while unregistering or releasing is ignored, and the object is still marked as
+        ' disposed below.
+        On Error Resume Next
+        If Not Me.disposedValue Then
+            If DDPal IsNot Nothing Then
+                If DD.PaletteListM.Contains(Me) Then DD.PaletteListM.Remove(Me)
+                DXLibMng.COM.ReleaseInstance(DDPal)
+                DDPal = Nothing
+                DD = Nothing
+            End If
+        End If
+        ' Set even when DDPal was already Nothing, so later calls do nothing.
+        Me.disposedValue = True
+    End Sub
+
+#Region " IDisposable Support "
+    ' Visual Basic は、この Dispose を正しく実装できるよう追加されました。
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ' このコードを変更しないでください。クリーンアップ コードを上の Dispose(ByVal disposing As Boolean) に記述します。
+        Dispose(True)
+        GC.SuppressFinalize(Me)
+    End Sub
+#End Region
+#End Region
+
+    Public Sub New(ByVal DirectDrawDevice As DirectDrawDevice, ByRef lpCaps As DDPCAPS, ByRef lpData() As PALETTEENTRY)
+        Me.DD = DirectDrawDevice
+        Me.DDPal = DD.CreatePalette(lpCaps, lpData)
+        ' Take the new interface out of the device's PaletteList and track this wrapper in
+        ' PaletteListM instead, so its release goes through Dispose.
+        DD.PaletteList.Remove(Me.DDPal)
+        DD.PaletteListM.Add(Me)
+        Me.PalLen = GetPalLen(lpCaps)
+    End Sub 'DirectDrawPalette
+
+    Public Sub New(ByVal DirectDrawDevice As DirectDrawDevice, ByVal Pointer As IntPtr)
+        ' Unlike the first constructor, this one removes nothing from PaletteList.
+        Me.DDPal = DirectCast(System.Runtime.InteropServices.Marshal.GetObjectForIUnknown(Pointer), DirectDraw.API.IDirectDrawPalette)
+        DirectDrawDevice.PaletteListM.Add(Me)
+        Me.DD = DirectDrawDevice
+        Dim caps As DDPCAPS
+        ' The entry count is read back from the palette itself, since no caps are passed in.
+        DirectDrawException.CheckDDHRESULT(Me.DDPal.GetCaps(caps))
+        Me.PalLen = GetPalLen(caps)
+    End Sub 'DirectDrawPalette
+
+    Public Sub New(ByVal DirectDrawDevice As DirectDrawDevice, ByVal IDDP As IDirectDrawPalette)
+        Me.DDPal = IDDP
+        DirectDrawDevice.PaletteListM.Add(Me)
+        Me.DD = DirectDrawDevice
+        Dim caps As DDPCAPS
+        DirectDrawException.CheckDDHRESULT(Me.DDPal.GetCaps(caps))
+        Me.PalLen = GetPalLen(caps)
+    End Sub 'DirectDrawPalette
+
+    ''' <summary>
+    ''' Maps one exact caps value to a size, e.g. P8BIT gives 256. The whole value is compared, so
+    ''' P8BIT combined with any other flag gives 0.
+    ''' </summary>
+    Public Function GetPalLen(ByVal lpCaps As DDPCAPS) As Integer
+        Select Case lpCaps
+            Case (DDPCAPS.[P1BIT])
+                Return 2
+            Case (DDPCAPS.[P2BIT])
+                Return 4
+            Case (DDPCAPS.[P4BIT])
+                Return 16
+            Case (DDPCAPS.[P8BIT])
+                Return 256
+            Case Else
+                Return 0
+        End Select
+    End Function 'GetPalLen
+
+#Region "プロパティ"
+    Public ReadOnly Property NativeInterface() As IDirectDrawPalette
+        Get
+            Return DDPal
+        End Get
+    End Property
+
+    Public ReadOnly Property NativePointer() As IntPtr
+        Get
+            ' GetComInterfaceForObject adds a reference on each call. The caller owns the returned
+            ' pointer and must release it.
+            Return System.Runtime.InteropServices.Marshal.GetComInterfaceForObject(DDPal, GetType(IDirectDrawPalette))
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Reads or writes the single entry at Index through a one-element array. The leading 0 is the
+    ''' flags argument.
+    ''' </summary>
+    Default Public Property [Entry](ByVal Index As Integer) As PALETTEENTRY
+        Get
+            Dim r As IntPtr = IntPtr.Zero
+            Dim PE(0) As PALETTEENTRY
+            DirectDrawException.CheckDDHRESULT(Me.DDPal.GetEntries(0, Index, 1, PE))
+            Return PE(0)
+        End Get
+        Set(ByVal value As PALETTEENTRY)
+            DirectDrawException.CheckDDHRESULT(Me.DDPal.SetEntries(0, Index, 1, New PALETTEENTRY(0) {value}))
+        End Set
+    End Property
+
+    Public Property Entries() As PALETTEENTRY()
+        Get
+            ' Sized to PalLen, so a palette with PalLen 0 gives an empty array.
+            Dim d(PalLen - 1) As PALETTEENTRY
+            DirectDrawException.CheckDDHRESULT(Me.DDPal.GetEntries(0, 0, Me.PalLen, d))
+            Return d
+        End Get
+        Set(ByVal value As PALETTEENTRY())
+            ' Always writes PalLen entries from index 0, whatever the length of value.
+            DirectDrawException.CheckDDHRESULT(Me.DDPal.SetEntries(0, 0, Me.PalLen, value))
+        End Set
+    End Property
+#End Region
+
+End Class 'DirectDrawPalette
+
+
+''' <summary>
+''' Wraps one IDirectDrawClipper for a DirectDrawDevice. Dispose removes it from ClipperListM if
+''' present and releases the interface.
+''' </summary>
+<DebuggerStepThrough()> Public Class DirectDrawClipper
+    Implements IDisposable
+
+#Region "内部設定"
+    ''' <summary>
+    ''' 親DirectDrawDeviceインスタンス
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private DD As DirectDrawDevice
+    ''' <summary>
+    ''' コンポーネント本体
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private DDClp As IDirectDrawClipper
+#End Region
+
+#Region "破棄メソッド"
+    Private disposedValue As Boolean = False        ' 重複する呼び出しを検出するには
+
+    Public ReadOnly Property Disposed() As Boolean
+        Get
+            Return disposedValue
+        End Get
+    End Property
+
+    ' IDisposable
+    Protected Overridable Sub Dispose(ByVal disposing As Boolean)
+        ' As for the palette, errors are ignored and the object is marked disposed regardless.
+        On Error Resume Next
+        If Not Me.disposedValue Then
+            If DDClp IsNot Nothing Then
+                If DD.ClipperListM.Contains(Me) Then DD.ClipperListM.Remove(Me)
+                DXLibMng.COM.ReleaseInstance(DDClp)
+                DDClp = Nothing
+                DD = Nothing
+            End If
+        End If
+        Me.disposedValue = True
+    End Sub
+
+#Region " IDisposable Support "
+    ' Visual Basic は、この Dispose を正しく実装できるよう追加されました。
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ' このコードを変更しないでください。クリーンアップ コードを上の Dispose(ByVal disposing As Boolean) に記述します。
+        Dispose(True)
+        GC.SuppressFinalize(Me)
+    End Sub
+#End Region
+#End Region
+
+    ''' <summary>
+    ''' Unlike the window constructor, this one leaves ClipperList and ClipperListM untouched and
+    ''' sets no window.
+    ''' </summary>
+    Public Sub New(ByVal DirectDrawDevice As DirectDrawDevice)
+        Me.DD = DirectDrawDevice
+        Me.DDClp = Me.DD.CreateClipper
+    End Sub 'DirectDrawClipper
+
+    Public Sub New(ByVal DirectDrawDevice As DirectDrawDevice, ByVal Parent As System.Windows.Forms.Control)
+        Me.DD = DirectDrawDevice
+        Me.DDClp = Me.DD.CreateClipper
+        ' As for palettes, the raw interface leaves ClipperList and this wrapper is tracked in
+        ' ClipperListM.
+        Me.DD.ClipperList.Remove(Me.DDClp)
+        Me.DD.ClipperListM.Add(Me)
+        ' Reading Parent.Handle creates the window handle if the control has none yet, so the
+        ' clipper gets a handle even before the control is shown.
+        Me.DDClp.SetHWnd(0, Parent.Handle)
+    End Sub 'DirectDrawClipper
+
+    Public Sub New(ByVal DirectDrawDevice As DirectDrawDevice, ByVal Pointer As IntPtr)
+        Me.DDClp = DirectCast(System.Runtime.InteropServices.Marshal.GetObjectForIUnknown(Pointer), DirectDraw.API.IDirectDrawClipper)
+        DirectDrawDevice.ClipperListM.Add(Me)
+        Me.DD = DirectDrawDevice
+    End Sub 'DirectDrawClipper
+
+    Public Sub New(ByVal DirectDrawDevice As DirectDrawDevice, ByVal IDDC As IDirectDrawClipper)
+        Me.DDClp = IDDC
+        DirectDrawDevice.ClipperListM.Add(Me)
+        Me.DD = DirectDrawDevice
+    End Sub 'DirectDrawClipper
+
+#Region "プロパティ"
+    Public ReadOnly Property NativeInterface() As IDirectDrawClipper
+        Get
+            Return DDClp
+        End Get
+    End Property 'NativeInterface
+
+    Public ReadOnly Property NativePointer() As IntPtr
+        Get
+            Return System.Runtime.InteropServices.Marshal.GetComInterfaceForObject(DDClp, GetType(IDirectDrawClipper))
+        End Get
+    End Property 'NativePointer
+
+    Public Property Handle() As IntPtr
+        Get
+            Dim r As IntPtr = IntPtr.Zero
+            Me.DDClp.GetHWnd(r)
+            Return r
+        End Get
+        Set(ByVal value As IntPtr)
+            Me.DDClp.SetHWnd(0, value)
+        End Set
+    End Property 'Handle
+#End Region
+
+End Class 'DirectDrawClipper
+
+End Namespace
