@@ -278,8 +278,66 @@ Public Class ExMidi
         Return CByte(bret + 1)
     End Function
     Public Sub WriteExMidi(ByVal FileName As String)
+        If _MidiData Is Nothing Then Exit Sub
 
+        ' A Standard MIDI File whose ticks are frames: the division is the fps and every tempo is
+        ' 1,000,000 us per quarter note, so ReadExMidi at the same fps gives back the same frames.
+        Dim st As New IO.FileStream(FileName, IO.FileMode.Create, IO.FileAccess.Write)
+        Dim sw As New IO.BinaryWriter(st)
+        sw.Write(New Byte() {&H4D, &H54, &H68, &H64, 0, 0, 0, 6, 0, 1})
+        sw.Write(New Byte() {CByte(_MidiData.Length >> 8), CByte(_MidiData.Length And &HFF), CByte(dtimeFix >> 8), CByte(dtimeFix And &HFF)})
 
+        For i = 0 To _MidiData.Length - 1
+            Dim trk As New IO.MemoryStream
+            Dim lastTime As ULong = 0
+            If _MidiData(i).Time IsNot Nothing Then
+                For Each mt As MidiTime In _MidiData(i).Time
+                    FEncode(trk, mt.abst - lastTime)
+                    lastTime = mt.abst
+                    trk.WriteByte(mt.msg)
+                    Select Case mt.msg
+                        Case &HFF
+                            trk.WriteByte(mt.data0)
+                            If mt.data0 = &H51 Then
+                                FEncode(trk, 3)
+                                trk.Write(New Byte() {&HF, &H42, &H40}, 0, 3)
+                            Else
+                                FEncode(trk, mt.meta.Length)
+                                trk.Write(mt.meta, 0, mt.meta.Length)
+                            End If
+                        Case &HF0, &HF7
+                            FEncode(trk, mt.meta.Length)
+                            trk.Write(mt.meta, 0, mt.meta.Length)
+                        Case Else
+                            Dim uppMsg = mt.msg And &HF0
+                            trk.WriteByte(mt.data0)
+                            If (uppMsg <> &HC0 And uppMsg <> &HD0) Then
+                                trk.WriteByte(mt.data1)
+                                If uppMsg = &HB0 And mt.data0 = 126 Then trk.WriteByte(mt.data2)
+                            End If
+                    End Select
+                Next
+            End If
+            trk.Write(New Byte() {0, &HFF, &H2F, 0}, 0, 4)
+
+            Dim len As Integer = CInt(trk.Length)
+            sw.Write(New Byte() {&H4D, &H54, &H72, &H6B, CByte(len >> 24 And &HFF), CByte(len >> 16 And &HFF), CByte(len >> 8 And &HFF), CByte(len And &HFF)})
+            sw.Write(trk.ToArray)
+        Next
+
+        sw.Close()
+        st.Close()
+    End Sub
+
+    Private Sub FEncode(ByVal stream As IO.Stream, ByVal value As ULong)
+        Dim buf As New List(Of Byte)
+        buf.Add(CByte(value And &H7F))
+        value >>= 7
+        Do While value > 0
+            buf.Insert(0, CByte(value And &H7F Or &H80))
+            value >>= 7
+        Loop
+        stream.Write(buf.ToArray, 0, buf.Count)
     End Sub
 
     Public Sub ResetExMidi()

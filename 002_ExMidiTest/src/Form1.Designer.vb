@@ -140,6 +140,19 @@ Partial Class Form1
         Me.Label1.TabIndex = 1
         Me.Label1.Text = "0/0"
         '
+        'trkFps
+        '
+        Me.trkFps.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.trkFps.AutoSize = False
+        Me.trkFps.Location = New System.Drawing.Point(408, 25)
+        Me.trkFps.Maximum = 840
+        Me.trkFps.Minimum = 1
+        Me.trkFps.Name = "trkFps"
+        Me.trkFps.Size = New System.Drawing.Size(160, 24)
+        Me.trkFps.TabIndex = 12
+        Me.trkFps.TickFrequency = 30
+        Me.trkFps.Value = 60
+        '
         'NumericUpDown1
         '
         Me.NumericUpDown1.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
@@ -216,19 +229,6 @@ Partial Class Form1
         Me.TrackBar2.TabIndex = 11
         Me.TrackBar2.TickFrequency = 10
         Me.TrackBar2.Value = 100
-        '
-        'trkFps
-        '
-        Me.trkFps.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.trkFps.AutoSize = False
-        Me.trkFps.Location = New System.Drawing.Point(408, 25)
-        Me.trkFps.Maximum = 840
-        Me.trkFps.Minimum = 1
-        Me.trkFps.Name = "trkFps"
-        Me.trkFps.Size = New System.Drawing.Size(160, 24)
-        Me.trkFps.TabIndex = 12
-        Me.trkFps.TickFrequency = 30
-        Me.trkFps.Value = 60
         '
         'nudLoopS
         '

@@ -53,7 +53,9 @@ Public Class Form1
         End If
     End Sub
     Private Sub SaveToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveToolStripMenuItem.Click
-
+        If sfd.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            ExMid.WriteExMidi(sfd.FileName)
+        End If
     End Sub
 
     Private Sub PlayToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PlayToolStripMenuItem.Click, _
