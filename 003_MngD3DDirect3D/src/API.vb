@@ -121,7 +121,7 @@ Partial Public Class API
           ByVal hFocusWindow As IntPtr, _
           ByVal BehaviorFlags As D3DCREATE, _
           ByRef pPresentationParameters As D3DPRESENT_PARAMETERS, _
-          ByRef ppReturnedDeviceInterface As IDirect3DDevice9) As D3DResult
+          <Out()> ByRef ppReturnedDeviceInterface As IDirect3DDevice9) As D3DResult
     End Interface
 
     ''' <summary>
@@ -253,7 +253,7 @@ Partial Public Class API
           ByVal Width As Integer, ByVal Height As Integer, _
           ByVal Levels As Integer, ByVal Usage As D3DUSAGE, _
           ByVal Format As D3DFORMAT, ByVal Pool As D3DPOOL, _
-          ByRef ppTexture As IDirect3DTexture9, _
+          <Out()> ByRef ppTexture As IDirect3DTexture9, _
           ByVal pSharedHandle As IntPtr) As D3DResult
         <PreserveSig()> Function CreateVolumeTexture(ByVal Width As Integer, _
           ByVal Height As Integer, ByVal Depth As Integer, _

@@ -150,11 +150,11 @@ Namespace DirectDraw
 
 				' -16777216 is &HFF000000, so the written value always has alpha 255 and
 				' BackColor's own alpha is ignored.
-				Dim cairo As Integer = -16777216 Or CInt(BackColor.B) << 16 Or CInt(BackColor.G) << 8 Or BackColor.R
+				Dim cairo As Integer = -16777216 Or CInt(BackColor.R) << 16 Or CInt(BackColor.G) << 8 Or BackColor.B
 
 				' Packed the same way as the background, with alpha forced to 255. It is written
 				' only when ChangeColor.A is 255.
-				Dim baseCol As Integer = -16777216 Or CInt(ChangeColor.B) << 16 Or CInt(ChangeColor.G) << 8 Or ChangeColor.R
+				Dim baseCol As Integer = -16777216 Or CInt(ChangeColor.R) << 16 Or CInt(ChangeColor.G) << 8 Or ChangeColor.B
 				' aux and baseAlp only choose the branch below: equal means ChangeColor is fully
 				' opaque.
 				Dim aux As Byte = ChangeColor.A

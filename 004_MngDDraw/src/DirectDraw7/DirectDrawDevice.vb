@@ -294,7 +294,7 @@ Public Class DirectDrawDevice
 
     Protected SurList As List(Of IDirectDrawSurface7)
 
-    Public Overridable ReadOnly Property GetSurfaces(ByVal dwFlags As DDENUMSURFACES) As List(Of DisplayMode)
+    Public Overridable ReadOnly Property GetSurfaces(ByVal dwFlags As DDENUMSURFACES) As List(Of IDirectDrawSurface7)
         Get
             Dim dwSize As New DDSURFACEDESC2
 
@@ -302,7 +302,7 @@ Public Class DirectDrawDevice
             SurList = New List(Of IDirectDrawSurface7)
 
             DirectDrawException.CheckDDHRESULT(DD.EnumSurfaces(dwFlags, dwSize, IntPtr.Zero, AddressOf cbEnumSurface))
-            Return DMode
+            Return SurList
         End Get
     End Property
 

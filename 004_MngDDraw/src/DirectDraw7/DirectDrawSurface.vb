@@ -472,7 +472,8 @@ Partial Public Class DirectDrawSurface
         DDS.dwSize = Marshal.SizeOf(DDS)
         ' Nothing as the rectangle locks the whole surface. The pointer stays in LockPtr until
         ' Unlock.
-        DirectDrawException.CheckDDHRESULT(DDSur.Lock(Nothing, DDS, DDLOCK.SURFACEMEMORYPTR, LockPtr))
+        DirectDrawException.CheckDDHRESULT(DDSur.Lock(Nothing, DDS, DDLOCK.SURFACEMEMORYPTR, IntPtr.Zero))
+        LockPtr = DDS.lpSurface
         Return DDS
     End Function
 
@@ -551,6 +552,9 @@ Partial Public Class DirectDrawSurface
         If SrcRectO.Right - SrcRectO.Left <= 0 Then Exit Sub
         Dim fx As New LPDDBLTFXINT
         fx.dwSize = Marshal.SizeOf(fx)
+        If MirrorX Then fx.dwDDFX = fx.dwDDFX Or DDBLTFX.MIRRORLEFTRIGHT
+        If MirrorY Then fx.dwDDFX = fx.dwDDFX Or DDBLTFX.MIRRORUPDOWN
+        If MirrorX Or MirrorY Then DrawFlags = DrawFlags Or DDBLT.DDFX
         DirectDrawException.CheckDDHRESULT(DDSur.Blt(DstRectO, SurfaceName.NativeInterface, SrcRectO, DrawFlags, fx))
     End Sub
 
