@@ -406,7 +406,7 @@ Namespace DirectDraw
             <PreserveSig()> Function GetCaps(ByRef lpDDDriverCaps As DDCAPSstruct, ByRef lpDDHELCaps As DDCAPSstruct) As DDResult
             <PreserveSig()> Function GetDisplayMode(ByRef lpDDSurfaceDesc As DDSURFACEDESCMON2) As DDResult
             <PreserveSig()> Function GetFourCCCodes(ByRef lpNumCodes As Integer, ByRef lpCodes As Integer) As DDResult
-            <PreserveSig()> Function GetGDISurface(ByRef lplpGDIDDSSurface As IDirectDrawSurface7) As DDResult
+            <PreserveSig()> Function GetGDISurface(<Out()> ByRef lplpGDIDDSSurface As IDirectDrawSurface7) As DDResult
             'Public HRESULT GetScanLine(
             '   LPDWORD lpdwScanLine
             ');
@@ -803,7 +803,7 @@ Namespace DirectDraw
             '    LPDDSCAPS2 lpDDSCaps,
             '    LPDIRECTDRAWSURFACE7xxxx * lplpDDAttachedSurface
             ')
-            <PreserveSig()> Function GetAttachedSurface(ByRef lpDDSCaps As DDSCAPS2struct, ByRef lplpDDAttachedSurface As IDirectDrawSurface7) As DDResult
+            <PreserveSig()> Function GetAttachedSurface(ByRef lpDDSCaps As DDSCAPS2struct, <Out()> ByRef lplpDDAttachedSurface As IDirectDrawSurface7) As DDResult
 
             'public HRESULT GetBltStatus (
             '    DWORD dwFlags
@@ -818,7 +818,7 @@ Namespace DirectDraw
             'public HRESULT GetClipper (
             '    LPDIRECTDRAWCLIPPER* lplpDDClipper
             ')
-            <PreserveSig()> Function GetClipper(ByRef lplpDDClipper As IDirectDrawClipper) As DDResult
+            <PreserveSig()> Function GetClipper(<Out()> ByRef lplpDDClipper As IDirectDrawClipper) As DDResult
 
             'public HRESULT GetColorKey(
             '    DWORD dwFlags,
@@ -845,7 +845,7 @@ Namespace DirectDraw
             'public HRESULT GetPalette (
             '    LPDIRECTDRAWPALETTE lplpDDPalette
             ')
-            <PreserveSig()> Function GetPalette(ByRef lplpDDPalette As IDirectDrawPalette) As DDResult
+            <PreserveSig()> Function GetPalette(<Out()> ByRef lplpDDPalette As IDirectDrawPalette) As DDResult
 
             'public HRESULT GetPixelFormat (
             '    LPDDPIXELFORMAT lpDDPixelFormat
@@ -932,7 +932,7 @@ Namespace DirectDraw
             ''' <summary>
             ''' Returns a plain Integer HRESULT, not a DDResult. 0 means success.
             ''' </summary>
-            <PreserveSig()> Function GetDDInterface(ByRef lplpDD As IDirectDraw7) As Integer
+            <PreserveSig()> Function GetDDInterface(<Out()> ByRef lplpDD As IDirectDraw7) As Integer
 
             ' public HRESULT PageLock(
             '   DWORD dwFlags
