@@ -6,11 +6,10 @@
    writing it as a PNG file, named by DDRAW_PRIMARY, after each Flip and each blit onto it; each
    Blt, BltFast and Flip is a line in the file named by DDRAW_LOG. Slots are numbered as API.vb
    declares them, after the three IUnknown slots; the others answer "not implemented". */
-#include <stdarg.h>
-#include <stdio.h>
 #include <stdlib.h>
 #include <time.h>
 #include "com.h"
+#include "log.h"
 
 #define DD_OK 0
 #define DDERR_INVALIDPARAMS ((int32_t)0x80070057)
@@ -178,19 +177,6 @@ static void gdiplus_start(void)
     if (token) return;
     GdiplusStartupInput in = {1, 0, 0, 0};
     GdiplusStartup(&token, &in, 0);
-}
-
-static void log_line(const char *fmt, ...)
-{
-    const char *path = getenv("DDRAW_LOG");
-    FILE *f = path ? fopen(path, "a") : 0;
-    if (!f) return;
-    va_list ap;
-    va_start(ap, fmt);
-    vfprintf(f, fmt, ap);
-    va_end(ap);
-    fputc('\n', f);
-    fclose(f);
 }
 
 static void show_primary(Surface *s)
@@ -370,7 +356,7 @@ static int32_t check_keys(Surface *s, Surface *src, uint32_t flags)
 static int32_t surface_Blt(Surface *s, const RECT *dst, Surface *src, const RECT *srcRect, uint32_t flags, const DDBLTFX *fx)
 {
     RECT d = whole_or(dst, s);
-    log_line("Blt %d,%d,%d,%d", d.Left, d.Top, d.Right, d.Bottom);
+    stub_log("DDRAW_LOG", "Blt %d,%d,%d,%d", d.Left, d.Top, d.Right, d.Bottom);
     if (busy(s) || (src && busy(src))) return DDERR_SURFACEBUSY;
     if (!(flags & DDBLT_COLORFILL) && !src) return DDERR_INVALIDPARAMS;
     if ((flags & (DDBLT_COLORFILL | DDBLT_DDFX)) && !fx) return DDERR_INVALIDPARAMS;
@@ -406,7 +392,7 @@ static int32_t surface_Blt(Surface *s, const RECT *dst, Surface *src, const RECT
 /* slot 7: no stretching, and refused while a clipper is attached, as BltFast does not clip. */
 static int32_t surface_BltFast(Surface *s, uint32_t x, uint32_t y, Surface *src, const RECT *srcRect, uint32_t trans)
 {
-    log_line("BltFast %d,%d", (int32_t)x, (int32_t)y);
+    stub_log("DDRAW_LOG", "BltFast %d,%d", (int32_t)x, (int32_t)y);
     if (!src) return DDERR_INVALIDPARAMS;
     if (s->clipper) return DDERR_BLTFASTCANTCLIP;
     if (busy(s) || busy(src)) return DDERR_SURFACEBUSY;
@@ -425,7 +411,7 @@ static int32_t surface_BltFast(Surface *s, uint32_t x, uint32_t y, Surface *src,
 static int32_t surface_Flip(Surface *s, Surface *target, uint32_t flags)
 {
     (void)flags;
-    log_line("Flip");
+    stub_log("DDRAW_LOG", "Flip");
     if (!s->back || (target && target != s->back)) return DDERR_NOTFLIPPABLE;
     if (busy(s) || busy(s->back)) return DDERR_SURFACEBUSY;
     uint32_t *p = s->pixels;
