@@ -471,8 +471,7 @@ static int32_t surface_SetColorKey(Surface *s, uint32_t flag, const DDCOLORKEY *
 static int32_t surface_GetDC(Surface *s, void **hdc)
 {
     if (!hdc) return DDERR_INVALIDPARAMS;
-    if (s->gp_graphics) return DDERR_SURFACEBUSY;
-    if (s->locked) return DDERR_SURFACEBUSY;
+    if (busy(s)) return DDERR_SURFACEBUSY;
     gdiplus_start();
     if (GdipCreateBitmapFromScan0((int)s->w, (int)s->h, (int)s->w * 4, PixelFormat32bppRGB, s->pixels, &s->gp_bitmap) != 0)
         return DDERR_CANTCREATEDC;
