@@ -87,6 +87,15 @@ Public Class DirectDrawTests
         AssertPixels(dst, Function(x, y) Pattern(7 - x, y))
         dst.DrawSurface(src, Nothing, Nothing, DDBLT.WAIT, False, True)
         AssertPixels(dst, Function(x, y) Pattern(x, 3 - y))
+        ' Clipped at the right edge and at the top, a mirrored draw shows there what the same draw
+        ' shows unclipped on a larger surface, 8 pixels further right and down.
+        Dim square = Source(8, 8)
+        Dim clipped As New DirectDrawSurface(Dev, 16, 16)
+        clipped.DrawSurface(square, Nothing, New Rectangle(8, -4, 16, 16), DDBLT.WAIT, True, True)
+        Dim large As New DirectDrawSurface(Dev, 32, 32)
+        large.DrawSurface(square, Nothing, New Rectangle(16, 4, 16, 16), DDBLT.WAIT, True, True)
+        Dim whole = Pixels(large)
+        AssertPixels(clipped, Function(x, y) If(x >= 8 And y < 12, whole(x + 8, y + 8), 0))
     End Sub
 
     <Fact>
@@ -129,8 +138,11 @@ Public Class DirectDrawTests
         Dim dst As New DirectDrawSurface(Dev, 16, 16)
         dst.FillRectangle(&H123456, 2, 3, 6, 8)
         dst.DrawRectangle(&HABCDEF, New Rectangle(8, 8, 6, 4))
+        ' Past the right and bottom edges: only the part inside is filled, and nothing throws.
+        dst.FillRectangle(&H777777, 12, 14, 20, 20)
         AssertPixels(dst, Function(x, y)
                               If x >= 2 And x < 6 And y >= 3 And y < 8 Then Return &H123456
+                              If x >= 12 And y >= 14 Then Return &H777777
                               If x >= 8 And x < 14 And y >= 8 And y < 12 And (x = 8 Or x = 13 Or y = 8 Or y = 11) Then Return &HABCDEF
                               Return 0
                           End Function)

@@ -10,7 +10,12 @@ Partial Public Class DirectDrawSurface
     ''' through Blt's colour fill.
     ''' </summary>
     Public Sub FillRectangle(ByVal cColor As Integer, ByVal X1 As Integer, ByVal Y1 As Integer, ByVal X2 As Integer, ByVal Y2 As Integer)
-        Dim DstRect As New WinAPI.RECT(Drawing.Rectangle.FromLTRB(X1, Y1, X2, Y2))
+        ' Blt without a clipper refuses a rectangle that reaches past the surface, so the fill is
+        ' clipped to it first; nothing is drawn when nothing is left.
+        Dim FillRect As Drawing.Rectangle = Drawing.Rectangle.FromLTRB(X1, Y1, X2, Y2)
+        FillRect.Intersect(New Drawing.Rectangle(Drawing.Point.Empty, Me.Size))
+        If FillRect.Width <= 0 Or FillRect.Height <= 0 Then Exit Sub
+        Dim DstRect As New WinAPI.RECT(FillRect)
         Dim fx As New LPDDBLTFXINT
         fx.dwSize = Marshal.SizeOf(fx)
         ' lpDDSPattern stands where native DDBLTFX keeps its fill colour.

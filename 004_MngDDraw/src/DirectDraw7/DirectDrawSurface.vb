@@ -520,16 +520,17 @@ Partial Public Class DirectDrawSurface
             ' 100-pixel source height stretched to 200 and a destination top of -20, the
             ' destination gains 20 and the source top gains 20 * (100 / 200) = 10. The Double
             ' product is rounded to the nearest integer on assignment. The ratio uses the source
-            ' height after it has been intersected with the source surface.
+            ' height after it has been intersected with the source surface. On a mirrored axis the
+            ' clipped part comes from the other side of the source, so that side is trimmed instead.
             Dim ddT As Integer = dT * (SrcRect.Height / DstRect.Height)
             DstRectO.Top += dT
-            SrcRectO.Top += ddT
+            If MirrorY Then SrcRectO.Bottom -= ddT Else SrcRectO.Top += ddT
         End If
         If DstRectO.Left < 0 Then
             Dim dL As Integer = -DstRectO.Left
             Dim ddL As Integer = dL * (SrcRect.Width / DstRect.Width)
             DstRectO.Left += dL
-            SrcRectO.Left += ddL
+            If MirrorX Then SrcRectO.Right -= ddL Else SrcRectO.Left += ddL
         End If
         ' The bottom and right edges are clipped against this surface's own size, so a destination
         ' that reaches past the surface is trimmed on both rectangles by the same scaled amounts.
@@ -537,13 +538,13 @@ Partial Public Class DirectDrawSurface
             Dim dB As Integer = DstRectO.Bottom - DestSize.Bottom
             Dim ddB As Integer = dB * (SrcRect.Height / DstRect.Height)
             DstRectO.Bottom -= dB
-            SrcRectO.Bottom -= ddB
+            If MirrorY Then SrcRectO.Top += ddB Else SrcRectO.Bottom -= ddB
         End If
         If DstRectO.Right > DestSize.Right Then
             Dim dR As Integer = DstRectO.Right - DestSize.Right
             Dim ddR As Integer = dR * (SrcRect.Width / DstRect.Width)
             DstRectO.Right -= dR
-            SrcRectO.Right -= ddR
+            If MirrorX Then SrcRectO.Left += ddR Else SrcRectO.Right -= ddR
         End If
         ' When clipping leaves nothing to draw in either rectangle, return without calling Blt.
         If DstRectO.Bottom - DstRectO.Top <= 0 Then Exit Sub
