@@ -138,14 +138,9 @@ Public Class Form1
         End If
     End Sub
 
-    Private Sub NumericUpDown1_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles NumericUpDown1.KeyDown
-        BWFps = Convert.ToUInt64(NumericUpDown1.Value)
-        ' Both controls share the 1 to 840 range, so CInt always fits.
-        trkFps.Value = CInt(BWFps)
-    End Sub
-
     Private Sub NumericUpDown1_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles NumericUpDown1.KeyUp
         BWFps = Convert.ToUInt64(NumericUpDown1.Value)
+        ' Both controls share the 1 to 840 range, so CInt always fits.
         trkFps.Value = CInt(BWFps)
     End Sub
 
