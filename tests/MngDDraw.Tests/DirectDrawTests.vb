@@ -204,6 +204,15 @@ Public Class DirectDrawTests
     End Sub
 
     <Fact>
+    Public Sub GetSurfaceFromDC_FindsTheOwnerOrThrowsNotFound()
+        Dim s As New DirectDrawSurface(Dev, 40, 30)
+        Assert.Same(s.NativeInterface, Dev.GetSurfaceFromDC(s.GetDC()))
+        Dim ex = Assert.Throws(Of DirectDrawException)(Sub() Dev.GetSurfaceFromDC(New IntPtr(12345)))
+        Assert.Equal(DDResult.DDERR_NOTFOUND, ex.Result)
+        s.ReleaseDC()
+    End Sub
+
+    <Fact>
     Public Sub Dispose_ReleasesEveryTrackedSurfacePaletteAndClipper()
         Dim primary As New DirectDrawSurface(Dev, True)
         Dim clipper As New DirectDrawClipper(Dev, New Control())

@@ -422,7 +422,7 @@ Namespace DirectDraw
             <PreserveSig()> Function SetDisplayMode(ByVal dwWidth As Integer, ByVal dwHeight As Integer, ByVal dwBpp As Integer, ByVal dwRefreshRate As Integer, ByVal dwFlags As DDSDM) As DDResult
             <PreserveSig()> Function WaitForVerticalBlank(<[In](), MarshalAs(UnmanagedType.I4)> ByVal dwFlags As DDWAITVB, ByVal hEvent As IntPtr) As DDResult
             <PreserveSig()> Function GetAvailableVidMem(ByRef lpDDSCaps2 As DDSCAPS2struct, ByRef lpdwTotal As UInteger, ByRef lpdwFree As UInteger) As DDResult
-            <PreserveSig()> Function GetSurfaceFromDC(ByVal hdc As IntPtr, ByVal lpDDS As IDirectDrawSurface7) As DDResult
+            <PreserveSig()> Function GetSurfaceFromDC(ByVal hdc As IntPtr, <Out()> ByRef lpDDS As IDirectDrawSurface7) As DDResult
             <PreserveSig()> Function RestoreAllSurfaces() As DDResult
             <PreserveSig()> Function TestCooperativeLevel() As DDResult
             ''' <summary>
