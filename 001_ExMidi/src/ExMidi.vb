@@ -183,7 +183,7 @@ Public Class ExMidi
                 Dim undi As Integer = -1
                 Dim tempoOff As Integer = 0
                 Dim unda As Integer
-                Dim bpm As Double = 1.0
+                Dim bpm As Double = 2.0
                 Do While st.Position < tpos + leng2
                     Dim mt As New MidiTime
                     FDecode(sr, mt.abst)
@@ -237,7 +237,6 @@ Public Class ExMidi
                                 mt.data1 = sr.ReadByte
 
                                 If uppMsg = &HB0 And mt.data0 = 126 Then
-                                    mt.data2 = sr.ReadByte
                                 ElseIf uppMsg = &HE0 Then
 
                                 End If
@@ -280,8 +279,8 @@ Public Class ExMidi
     Public Sub WriteExMidi(ByVal FileName As String)
         If _MidiData Is Nothing Then Exit Sub
 
-        ' A Standard MIDI File whose ticks are frames: the division is the fps and every tempo is
-        ' 1,000,000 us per quarter note, so ReadExMidi at the same fps gives back the same frames.
+        ' A Standard MIDI File of two ticks a frame: the division is the fps and every tempo is the
+        ' default 500,000 us per quarter note, so ReadExMidi at the same fps gives back the same frames.
         Dim st As New IO.FileStream(FileName, IO.FileMode.Create, IO.FileAccess.Write)
         Dim sw As New IO.BinaryWriter(st)
         sw.Write(New Byte() {&H4D, &H54, &H68, &H64, 0, 0, 0, 6, 0, 1})
@@ -292,7 +291,7 @@ Public Class ExMidi
             Dim lastTime As ULong = 0
             If _MidiData(i).Time IsNot Nothing Then
                 For Each mt As MidiTime In _MidiData(i).Time
-                    FEncode(trk, mt.abst - lastTime)
+                    FEncode(trk, 2UL * (mt.abst - lastTime))
                     lastTime = mt.abst
                     trk.WriteByte(mt.msg)
                     Select Case mt.msg
@@ -300,7 +299,7 @@ Public Class ExMidi
                             trk.WriteByte(mt.data0)
                             If mt.data0 = &H51 Then
                                 FEncode(trk, 3)
-                                trk.Write(New Byte() {&HF, &H42, &H40}, 0, 3)
+                                trk.Write(New Byte() {&H7, &HA1, &H20}, 0, 3)
                             Else
                                 FEncode(trk, mt.meta.Length)
                                 trk.Write(mt.meta, 0, mt.meta.Length)
@@ -313,7 +312,6 @@ Public Class ExMidi
                             trk.WriteByte(mt.data0)
                             If (uppMsg <> &HC0 And uppMsg <> &HD0) Then
                                 trk.WriteByte(mt.data1)
-                                If uppMsg = &HB0 And mt.data0 = 126 Then trk.WriteByte(mt.data2)
                             End If
                     End Select
                 Next
@@ -450,7 +448,7 @@ Public Class ExMidi
     Dim saveVolume As Integer = 0
     Public Sub SetMidiVolume()
         If saveVolume = 0 Then MidiOut.midiOutGetVolume(hMidi, saveVolume)
-        MidiOut.midiOutSetVolume(hMidi, &HFFFF)
+        MidiOut.midiOutSetVolume(hMidi, &HFFFFFFFF)
 
     End Sub
 

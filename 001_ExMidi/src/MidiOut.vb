@@ -2,22 +2,23 @@ Class MidiOut
     <System.Runtime.InteropServices.DllImport("winmm.dll", EntryPoint:="midiOutShortMsg", ExactSpelling:=True, CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
     Public Shared Function midiOutShortMsg(ByVal hmo As IntPtr, ByVal dwMsg As Integer) As Integer
     End Function
-    <System.Runtime.InteropServices.DllImport("winmm.dll", EntryPoint:="midiOutShortMsg", ExactSpelling:=True, CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
     Public Shared Function midiOutShortMsg(ByVal hmo As IntPtr, ByVal Msg0 As Byte, ByVal Msg1 As Byte, ByVal Msg2 As Byte, ByVal Msg3 As Byte) As Integer
+        ' midiOutShortMsg takes one packed dword; Msg0 is its high byte and Msg3 the status byte.
+        Return midiOutShortMsg(hmo, CInt(Msg0) << 24 Or CInt(Msg1) << 16 Or CInt(Msg2) << 8 Or Msg3)
     End Function
     Public Shared Sub ShortMsg(ByVal hmo As IntPtr, ByVal msg As Integer, ByVal val1 As Integer, ByVal val2 As Integer)
         midiOutShortMsg(hmo, CInt(msg Or val1 << 8 Or val2 << 16))
     End Sub
 
     Public Shared Sub ShortMsg(ByVal hmo As IntPtr, ByVal ParamArray msg() As Byte)
-        Dim cnt As Integer = msg.Length \ &H10
+        Dim cnt As Integer = ((msg.Length + 3) \ 4) * 4
         ReDim Preserve msg(cnt - 1)
 
         Dim byte0 As Byte
         Dim byte1 As Byte
         Dim byte2 As Byte
         Dim byte3 As Byte
-        For i = 0 To msg.Length - 1 Step 4
+        For i = 0 To msg.Length \ 4 - 1
             If i * &H4 < msg.Length Then
                 byte0 = msg(i * 4)
             End If
@@ -61,13 +62,15 @@ Class MidiOut
     End Function
     Public Delegate Sub MidiOutProc(ByVal hmo As IntPtr, ByVal hwnd As UInt32, ByVal dwInstance As Integer, ByVal dwParam1 As Integer, ByVal dwParam2 As Integer)
     Public Structure MIDIHDR
-        Public lpData() As Byte
+        Public lpData As IntPtr
         Public dwBufferLength As Integer
         Public dwBytesRecorded As Integer
-        Public dwUser As Integer
+        Public dwUser As IntPtr
         Public dwFlags As Integer
         Public lpNext As IntPtr
-        Public Reserved As Integer
+        Public Reserved As IntPtr
+        Public dwOffset As Integer
+        <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=8)> Public dwReserved() As IntPtr
     End Structure
 
 

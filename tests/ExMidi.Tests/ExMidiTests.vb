@@ -20,12 +20,13 @@ Public Class ExMidiTests
     End Sub
 
     ' Format 1, 96 ticks a quarter note. Track 0: tempo 500000 at tick 0, channel 1 note 0-96,
-    ' tempo 1000000 at tick 192. Track 1: channel 0 notes 96-192 and 192-288 in running status.
+    ' tempo 1000000 at tick 192. Track 1: channel 0 mono mode (controller 126) at tick 0, notes
+    ' 96-192 and 192-288 in running status.
     ' At 60 fps ticks 96, 192 and 288 fall on frames 30, 60 and 120.
     Private Shared Function TwoTrackFile() As Byte()
         Dim trk0 As Byte() = {0, &HFF, &H51, 3, &H7, &HA1, &H20, 0, &H91, &H40, &H50, &H60, &H81, &H40, 0,
                               &H60, &HFF, &H51, 3, &HF, &H42, &H40, 0, &HFF, &H2F, 0}
-        Dim trk1 As Byte() = {&H60, &H90, &H3C, &H64, &H60, &H3C, 0, 0, &H3E, &H64, &H60, &H3E, 0, 0, &HFF, &H2F, 0}
+        Dim trk1 As Byte() = {0, &HB0, &H7E, 1, &H60, &H90, &H3C, &H64, &H60, &H3C, 0, 0, &H3E, &H64, &H60, &H3E, 0, 0, &HFF, &H2F, 0}
         Dim ms As New MemoryStream
         ms.Write({&H4D, &H54, &H68, &H64, 0, 0, 0, 6, 0, 1, 0, 2, 0, 96}, 0, 14)
         For Each trk In {trk0, trk1}
@@ -51,15 +52,23 @@ Public Class ExMidiTests
             Assert.Equal(96S, mid.GetOriginalDeltaTime())
             Assert.Equal(120UL, mid.Length)
             Assert.Equal({0UL, 0UL, 30UL, 60UL}, Frames(mid.MidiData(0)))
-            Assert.Equal({30UL, 60UL, 60UL, 120UL}, Frames(mid.MidiData(1)))
+            Assert.Equal({0UL, 30UL, 60UL, 60UL, 120UL}, Frames(mid.MidiData(1)))
             ' Running status: the note-off keeps the note-on status and reads its two data bytes.
-            Dim off = mid.MidiData(1).Time(1)
+            Dim off = mid.MidiData(1).Time(2)
             Assert.Equal({&H90, &H3C, 0}, {off.msg, off.data0, off.data1})
 
             ' Without an fps the file's own division is the frame rate.
             mid.ReadExMidi(MidiPath)
             Assert.Equal(96S, mid.GetDeltaTime())
             Assert.Equal(192UL, mid.Length)
+
+            ' With the first tempo made a text event, no tempo precedes the notes: the default is
+            ' 500000 us a quarter note.
+            Dim noTempo = TwoTrackFile()
+            noTempo(24) = &H1
+            File.WriteAllBytes(MidiPath, noTempo)
+            mid.ReadExMidi(MidiPath, 60)
+            Assert.Equal({0UL, 0UL, 30UL, 60UL}, Frames(mid.MidiData(0)))
         End Using
     End Sub
 
@@ -78,7 +87,7 @@ Public Class ExMidiTests
             Assert.True(mid.PlayExMidi(121))
 
             Assert.Equal({0UL, 30UL, 60UL, 120UL}, sent.Keys.ToArray())
-            Assert.Equal("midiOutShortMsg 00284091", sent(0))
+            Assert.Equal("midiOutShortMsg 00284091 midiOutShortMsg 00017EB0", sent(0))
             Assert.Equal("midiOutShortMsg 00004081 midiOutShortMsg 00323C90", sent(30))
             Assert.Equal("midiOutShortMsg 00003C90 midiOutShortMsg 00323E90", sent(60))
             Assert.Equal("midiOutShortMsg 00003E90", sent(120))
@@ -108,8 +117,8 @@ Public Class ExMidiTests
         mid.Dispose()
         Dim lines = LogLines()
         Dim start = Array.IndexOf(lines, "midiOutGetVolume 80008000")
-        Assert.Equal({"midiOutGetVolume 80008000", "midiOutSetVolume 0000FFFF", "midiOutSetVolume 80008000",
-                      "midiOutGetVolume 80008000", "midiOutSetVolume 0000FFFF"}, lines.Skip(start).Take(before - start).ToArray())
+        Assert.Equal({"midiOutGetVolume 80008000", "midiOutSetVolume FFFFFFFF", "midiOutSetVolume 80008000",
+                      "midiOutGetVolume 80008000", "midiOutSetVolume FFFFFFFF"}, lines.Skip(start).Take(before - start).ToArray())
         Assert.Equal({"midiOutSetVolume 80008000", "midiOutReset", "midiOutClose"}, lines.Skip(before).ToArray())
     End Sub
 
