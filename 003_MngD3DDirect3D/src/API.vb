@@ -167,7 +167,7 @@ Partial Public Class API
         ''' <param name="pCursorBitmap">32bit RGB、A8RGB、A8R8G8B8 ビットマップを持つオフスクリーン サーフェイス</param>
         <PreserveSig()> Function SetCursorProperties( _
           ByVal XHotSpot As Integer, ByVal YHotSpot As Integer, _
-          ByRef pCursorBitmap As IDirect3DSurface9) As D3DResult
+          ByVal pCursorBitmap As IDirect3DSurface9) As D3DResult
         ''' <summary>指定した座標にカーソルを移動する</summary>
         ''' <param name="X">x 座標</param>
         ''' <param name="Y">y 座標</param>
@@ -321,7 +321,7 @@ Partial Public Class API
           ByVal Height As Integer, ByVal Format As D3DFORMAT, _
           ByVal MultiSample As D3DMULTISAMPLE_TYPE, _
           ByVal MultisampleQuality As Integer, ByVal Lockable As Boolean, _
-          ByVal ppSurface As IDirect3DSurface9, ByVal pSharedHandle As IntPtr) _
+          <Out()> ByRef ppSurface As IDirect3DSurface9, ByVal pSharedHandle As IntPtr) _
           As D3DResult
         <PreserveSig()> Function CreateDepthStencilSurface(ByVal Width As Integer, _
           ByVal Height As Integer, ByVal Format As D3DFORMAT, _
