@@ -122,13 +122,15 @@ Public Class DirectDrawTests
         dst.DrawSurfaceTiled(src, fill, Point.Empty)
         AssertPixels(dst, Function(x, y) If(fill.Contains(x, y), Pattern(x Mod 8, y Mod 8), 0))
 
-        Dim scaled As New DirectDrawSurface(Dev, 64, 64)
-        fill = New Rectangle(3, 5, 40, 30)
-        scaled.DrawSurfaceTiled(src, fill, Point.Empty, DDBLTFAST.WAIT, New Size(16, 16))
-        Dim p = Pixels(scaled)
-        For y = 0 To 63
-            For x = 0 To 63
-                Assert.True(fill.Contains(x, y) = (p(x, y) <> 0), String.Format("({0},{1})", x, y))
+        ' Scaled, near the origin and far from it.
+        For Each fill In {New Rectangle(3, 5, 40, 30), New Rectangle(40, 36, 20, 20)}
+            Dim scaled As New DirectDrawSurface(Dev, 64, 64)
+            scaled.DrawSurfaceTiled(src, fill, Point.Empty, DDBLTFAST.WAIT, New Size(16, 16))
+            Dim p = Pixels(scaled)
+            For y = 0 To 63
+                For x = 0 To 63
+                    Assert.True(fill.Contains(x, y) = (p(x, y) <> 0), String.Format("({0},{1})", x, y))
+                Next
             Next
         Next
     End Sub
@@ -161,6 +163,26 @@ Public Class DirectDrawTests
         Assert.Equal(1, Pixels(s)(0, 0))
     End Sub
 
+    ' A subclass makes its surface again at another size through ChangeProperty.
+    Private Class ResizableSurface
+        Inherits DirectDrawSurface
+        Public Sub New(ByVal Dev As DirectDrawDevice)
+            MyBase.New(Dev, 4, 4)
+        End Sub
+        Public Sub Resize(ByVal Width As Integer, ByVal Height As Integer)
+            ChangeProperty(Width, Height)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub ChangeProperty_MakesTheSurfaceAgainOnTheSameDevice()
+        Dim s As New ResizableSurface(Dev)
+        s.Resize(8, 6)
+        Assert.True(s.IsActive)
+        Assert.Equal(New Size(8, 6), s.Size)
+        Assert.Same(Dev, s.GetOwner())
+    End Sub
+
     <Fact>
     Public Sub RGBAndToColor_FollowTheDisplayMode()
         Dev.SetDisplayMode(640, 480, 16, 0)
@@ -186,11 +208,17 @@ Public Class DirectDrawTests
     <Fact>
     Public Sub PaletteEntries_RoundTrip()
         Dim entries = Enumerable.Range(0, 256).Select(Function(i) New PALETTEENTRY With {.peRed = CByte(i), .peGreen = CByte(255 - i), .peBlue = CByte(i \ 2)}).ToArray()
-        Dim pal As New DirectDrawPalette(Dev, DDPCAPS.P8BIT, entries)
+        ' The size comes from the bit depth whatever other flags the caps carry.
+        Dim pal As New DirectDrawPalette(Dev, DDPCAPS.P8BIT Or DDPCAPS.ALLOW256, entries)
         Assert.Equal(entries, pal.Entries)
-        pal(5) = New PALETTEENTRY With {.peRed = 1, .peGreen = 2, .peBlue = 3}
-        Assert.Equal(New PALETTEENTRY With {.peRed = 1, .peGreen = 2, .peBlue = 3}, pal(5))
+        entries(5) = New PALETTEENTRY With {.peRed = 1, .peGreen = 2, .peBlue = 3}
+        pal(5) = entries(5)
+        Assert.Equal(entries(5), pal(5))
         Assert.Equal(entries(6), pal.Entries(6))
+        ' A shorter array sets only as many entries as it holds.
+        Dim first = {New PALETTEENTRY With {.peRed = 9}, New PALETTEENTRY With {.peGreen = 9}}
+        pal.Entries = first
+        Assert.Equal(first.Concat(entries.Skip(2)), pal.Entries)
     End Sub
 
     <Fact>

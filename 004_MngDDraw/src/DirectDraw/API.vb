@@ -256,15 +256,15 @@ Namespace DirectDraw
 #Region "Directdraw"
 
 #Region "GUIDS"
-		Public Const IID_IDirectDraw As String = "6C14DB80A733-11CE-A521-0020AF0BE560"
-		Public Const IID_IDirectDraw2 As String = "B3A6F3E02B43-11CF-A2DE-00AA00B93356"
+		Public Const IID_IDirectDraw As String = "6C14DB80-A733-11CE-A521-0020AF0BE560"
+		Public Const IID_IDirectDraw2 As String = "B3A6F3E0-2B43-11CF-A2DE-00AA00B93356"
 		Public Const IID_IDirectDraw4 As String = "9c59509a-39bd-11d1-8c4a-00c04fd930c5"
 		''' <summary>
 		''' New Guid(IID_IDirectDraw7) is the iid passed to DirectDrawCreateEx. This text must stay
 		''' equal to the Guid attribute on IDirectDraw7.
 		''' </summary>
 		Public Const IID_IDirectDraw7 As String = "15e65ec0-3b9c-11d2-b92f-00609797ea5b"
-		Public Const IID_IDirectDrawSurface As String = "6C14DB81-A733-11CE-A521-0020AF0BE56"
+		Public Const IID_IDirectDrawSurface As String = "6C14DB81-A733-11CE-A521-0020AF0BE560"
 		Public Const IID_IDirectDrawSurface2 As String = "57805885-6eec-11cf-9441-a82303c10e27"
 		Public Const IID_IDirectDrawSurface3 As String = "DA044E00-69B2-11D0-A1D5-00AA00B8DFBB"
 		Public Const IID_IDirectDrawSurface4 As String = "0B2B8630-AD35-11D0-8EA6-00609797EA5B"
@@ -705,7 +705,7 @@ Namespace DirectDraw
             '    LPDDSURFACEDESK lpddsd2,
             '    DWORD dwFlags
             ')
-            <PreserveSig()> Function SetSurfaceDesc(ByVal lpddsd2 As DDSURFACEDESC2, ByVal dwFlags As Integer) As Integer
+            <PreserveSig()> Function SetSurfaceDesc(ByRef lpddsd2 As DDSURFACEDESC2, ByVal dwFlags As Integer) As Integer
 
             ''' <summary>
             ''' This and the other parameterless declarations up to ChangeUniquenessValue hold their
@@ -948,7 +948,7 @@ Namespace DirectDraw
             '    LPDDSURFACEDESK lpddsd2,
             '    DWORD dwFlags
             ')
-            <PreserveSig()> Function SetSurfaceDesc(ByVal lpddsd2 As DDSURFACEDESC2, ByVal dwFlags As Integer) As Integer
+            <PreserveSig()> Function SetSurfaceDesc(ByRef lpddsd2 As DDSURFACEDESC2, ByVal dwFlags As Integer) As Integer
 
             <PreserveSig()> Function SetPrivateData() As Integer
 
@@ -991,11 +991,11 @@ Namespace DirectDraw
 		''' Called once per DirectDraw driver during DirectDrawEnumerate. The strings and GUID are
 		''' only valid inside the call.
 		''' </summary>
-		Public Delegate Function dDDEnumCallback(ByRef lpGUID As Guid, <MarshalAs(UnmanagedType.LPStr)> ByRef lpDriverDescription As String, <MarshalAs(UnmanagedType.LPStr)> ByRef lpDriverName As String, ByVal lpContext As IntPtr) As DDResult
+		Public Delegate Function dDDEnumCallback(ByRef lpGUID As Guid, <MarshalAs(UnmanagedType.LPStr)> ByVal lpDriverDescription As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpDriverName As String, ByVal lpContext As IntPtr) As DDResult
 		''' <summary>
 		''' Same as dDDEnumCallback, plus the monitor handle for the device being listed.
 		''' </summary>
-		Public Delegate Function dDDEnumCallbackEX(ByRef lpGUID As Guid, <MarshalAs(UnmanagedType.LPStr)> ByRef lpDriverDescription As String, <MarshalAs(UnmanagedType.LPStr)> ByRef lpDriverName As String, ByVal lpContext As IntPtr, ByVal hm As IntPtr) As DDResult
+		Public Delegate Function dDDEnumCallbackEX(ByRef lpGUID As Guid, <MarshalAs(UnmanagedType.LPStr)> ByVal lpDriverDescription As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpDriverName As String, ByVal lpContext As IntPtr, ByVal hm As IntPtr) As DDResult
 		''' <summary>
 		''' Called once per display mode. Returning DDENUMRET's cancel value stops the enumeration
 		''' early. The mode description is only valid inside the call.

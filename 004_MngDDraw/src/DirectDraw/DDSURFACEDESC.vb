@@ -14,6 +14,7 @@ Public Structure DDSURFACEDESC
      Public dwBackBufferCount As Integer
      Public dwZBufferBitDepth As Integer
      Public dwAlphaBitDepth As Integer
+     Public dwReserved As Integer
      Public lpSurface As IntPtr
      Public ddckCKDestOverlay As DDCOLORKEY
      Public ddckCKDestBlt As DDCOLORKEY

@@ -23,8 +23,8 @@ Namespace DirectDraw7
     ''' <remarks></remarks>
     Private DDPal As IDirectDrawPalette
     ''' <summary>
-    ''' Number of palette entries, set from the caps by GetPalLen. It stays 0 when the caps are not
-    ''' one of the four recognised values.
+    ''' Number of palette entries, set from the caps by GetPalLen. It stays 0 when the caps hold none
+    ''' of the four bit-depth flags.
     ''' </summary>
     Private PalLen As Integer = 0
 #End Region
@@ -97,11 +97,11 @@ Namespace DirectDraw7
     End Sub 'DirectDrawPalette
 
     ''' <summary>
-    ''' Maps one exact caps value to a size, e.g. P8BIT gives 256. The whole value is compared, so
-    ''' P8BIT combined with any other flag gives 0.
+    ''' Maps the caps' bit-depth flag to a size, e.g. P8BIT gives 256. Other flags such as ALLOW256
+    ''' are left out of the comparison.
     ''' </summary>
     Public Function GetPalLen(ByVal lpCaps As DDPCAPS) As Integer
-        Select Case lpCaps
+        Select Case lpCaps And (DDPCAPS.P1BIT Or DDPCAPS.P2BIT Or DDPCAPS.P4BIT Or DDPCAPS.P8BIT)
             Case (DDPCAPS.[P1BIT])
                 Return 2
             Case (DDPCAPS.[P2BIT])
@@ -154,8 +154,8 @@ Namespace DirectDraw7
             Return d
         End Get
         Set(ByVal value As PALETTEENTRY())
-            ' Always writes PalLen entries from index 0, whatever the length of value.
-            DirectDrawException.CheckDDHRESULT(Me.DDPal.SetEntries(0, 0, Me.PalLen, value))
+            ' Writes from index 0 as many entries as value holds, at most PalLen.
+            DirectDrawException.CheckDDHRESULT(Me.DDPal.SetEntries(0, 0, Math.Min(Me.PalLen, value.Length), value))
         End Set
     End Property
 #End Region

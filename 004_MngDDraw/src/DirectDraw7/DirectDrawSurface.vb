@@ -214,28 +214,34 @@ Partial Public Class DirectDrawSurface
 #Region "Change mode"
     'Change mode
     Protected Sub ChangeProperty(ByVal DoubleBuffer As Boolean)
+        ' ReleaseSurface clears DD, so the device is kept for Init.
+        Dim Device As DirectDrawDevice = DD
         ReleaseSurface()
-        Init(DD, DoubleBuffer)
+        Init(Device, DoubleBuffer)
     End Sub
 
     Protected Sub ChangeProperty(ByRef Desc As DDSURFACEDESC2)
+        Dim Device As DirectDrawDevice = DD
         ReleaseSurface()
-        Init(DD, Desc)
+        Init(Device, Desc)
     End Sub
 
     Protected Sub ChangeProperty(ByVal Size As Size)
+        Dim Device As DirectDrawDevice = DD
         ReleaseSurface()
-        Init(DD, Size.Width, Size.Height)
+        Init(Device, Size.Width, Size.Height)
     End Sub
 
     Protected Sub ChangeProperty(ByVal Width As Integer, ByVal Height As Integer)
+        Dim Device As DirectDrawDevice = DD
         ReleaseSurface()
-        Init(DD, Width, Height)
+        Init(Device, Width, Height)
     End Sub
 
     Protected Sub ChangeProperty(ByVal Surface As DirectDrawSurface, ByVal Caps As DDSCAPS2struct)
+        Dim Device As DirectDrawDevice = DD
         ReleaseSurface()
-        Init(DD, Surface, Caps)
+        Init(Device, Surface, Caps)
     End Sub
 
 #End Region
@@ -651,8 +657,8 @@ Partial Public Class DirectDrawSurface
         DstRect.Offset(-Offset.X, -Offset.Y)
 
         ' The +1 on each upper bound covers the partial tile at the right and bottom edges.
-        For iY As Integer = DstRect.Y \ CInt(SrcRect.Height * ScaleY) To DstRect.Bottom \ CInt(SrcRect.Height * ScaleY) + 1
-            For iX As Integer = DstRect.X \ CInt(SrcRect.Width * ScaleX) To DstRect.Right \ CInt(SrcRect.Width * ScaleX) + 1
+        For iY As Integer = DstRect.Y \ SrcRect.Height To DstRect.Bottom \ SrcRect.Height + 1
+            For iX As Integer = DstRect.X \ SrcRect.Width To DstRect.Right \ SrcRect.Width + 1
                 SrcTileRect = SrcRect
                 Dim TileLocation As Drawing.Rectangle = DstRect
                 TileLocation.Offset(-iX * SrcRect.Width, -iY * SrcRect.Height)
@@ -773,7 +779,9 @@ Partial Public Class DirectDrawSurface
             gr.TextRenderingHint = Drawing.Text.TextRenderingHint.SingleBitPerPixelGridFit
             ' cColor is 32-bit ARGB with alpha in the top byte, so a value such as &H00FF0000 has
             ' alpha 0.
-            gr.DrawString(DrawText, fon, New Drawing.SolidBrush(Drawing.Color.FromArgb(cColor)), DrawPoint)
+            Using br As New Drawing.SolidBrush(Drawing.Color.FromArgb(cColor))
+                gr.DrawString(DrawText, fon, br, DrawPoint)
+            End Using
         End Using
     End Sub
 
