@@ -56,8 +56,6 @@ Public Class ExMidi
         Dim st As New IO.FileStream(FileName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
         Dim sr As New IO.BinaryReader(st)
         Dim pos As Integer
-        Dim flgMidi As Boolean = False
-        Dim en As Boolean = True
         Dim ret As Integer = sr.ReadInt32
         Dim len As Integer
         Dim leng As Integer
@@ -69,19 +67,15 @@ Public Class ExMidi
             ret = sr.ReadInt16
 
             ret = sr.ReadInt16
-            ReDim _MidiData(CInt((ret And &HFF00) >> 8 Or (ret And &HFF) << 8) - 1)
+            ReDim _MidiData(((ret And &HFF00) >> 8 Or (ret And &HFF) << 8) - 1)
             ret = sr.ReadInt16
-            dtime = CShort(CInt((ret And &HFF00) >> 8 Or (ret And &HFF) << 8))
+            dtime = CShort((ret And &HFF00) >> 8 Or (ret And &HFF) << 8)
             If dtime < 0 Then dtime = 120
-            If stdFps = 0 Then stdFps = CInt(dtime)
+            If stdFps = 0 Then stdFps = dtime
             dtimeFix = CShort(stdFps)
-            flgMidi = True
 
             Dim tempoTime As New List(Of ULong)
             Dim tempoList As New List(Of Integer)
-            Dim tsList As New List(Of ULong)
-            Dim tsData As New List(Of SByte)
-            Dim meters As New List(Of Byte)
 
             pos = CInt(st.Position)
             For i = 0 To _MidiData.Length - 1
@@ -91,18 +85,16 @@ Public Class ExMidi
                     ret = sr.ReadInt32
                 Loop
 
-                Dim repList As New List(Of MidiTime)
                 len = sr.ReadInt32
                 len = (len And &HFF) << 24 And &HFF000000 Or (len And &HFF00) << 8 And &HFF0000 Or (len And &HFF0000) >> 8 And &HFF00 Or (len And &HFF000000) >> 24 And &HFF
                 Dim priMsg As Byte = 0
-                Dim maxTime As ULong = 0
                 Dim tpos As Integer = CInt(st.Position)
-                Dim tst As Integer = 0
+                Dim absTick As Integer = 0
                 Do While st.Position < tpos + len
                     Dim mt2 As New MidiTime
                     FDecode(sr, mt2.abst)
-                    mt2.abst += tst
-                    tst = CInt(mt2.abst)
+                    mt2.abst += absTick
+                    absTick = CInt(mt2.abst)
                     mt2.msg = sr.ReadByte
                     Select Case mt2.msg
                         Case &HFF
@@ -161,7 +153,6 @@ Public Class ExMidi
             Next
 
             Dim maxlen As ULong = 0
-            Dim maxlen2 As Integer = &H7FFFFFFF
 
             st.Position = pos
             For i = 0 To _MidiData.Length - 1
@@ -177,36 +168,31 @@ Public Class ExMidi
                 Dim priMsg As Byte = 0
                 Dim maxTime As ULong = 0
                 Dim tpos As Integer = CInt(st.Position)
-                Dim msl As Integer = 0
-                Dim tst As Integer = 0
-                Dim nowTempo As Integer = 0
-                Dim undi As Integer = -1
+                Dim tempoFrame As Integer = 0
+                Dim tempoTick As Integer = 0
+                Dim lastChange As Integer = -1
                 Dim tempoOff As Integer = 0
-                Dim unda As Integer
+                Dim toChange As Integer
                 Dim bpm As Double = 2.0
                 Do While st.Position < tpos + leng2
                     Dim mt As New MidiTime
                     FDecode(sr, mt.abst)
-                    Dim und As ULong = 0
-
-                    Dim und2 As Integer = -1
+                    Dim changeTick As ULong = 0
                     For ij = 0 To tempoTime.Count - 1
-                        If tempoTime(ij) <= tst + tempoOff + mt.abst AndAlso undi < tempoTime(ij) Then
-                            If und <= tempoTime(ij) Then
-                                und2 = tempoList(ij)
-                                und = tempoTime(ij)
-                                undi = CInt(und)
-                                unda = CInt(und - (tst + tempoOff))
-                                tst += (tempoOff + unda)
-                                msl += Math.Floor(CDbl(tempoOff + unda) * (CDbl(stdFps) / (dtime * bpm)))
-                                tempoOff = -unda
-                                nowTempo = und2
-                                bpm = 1000000.0 / und2
+                        If tempoTime(ij) <= tempoTick + tempoOff + mt.abst AndAlso lastChange < tempoTime(ij) Then
+                            If changeTick <= tempoTime(ij) Then
+                                changeTick = tempoTime(ij)
+                                lastChange = CInt(changeTick)
+                                toChange = CInt(changeTick - (tempoTick + tempoOff))
+                                tempoTick += (tempoOff + toChange)
+                                tempoFrame += Math.Floor((tempoOff + toChange) * (stdFps / (dtime * bpm)))
+                                tempoOff = -toChange
+                                bpm = 1000000.0 / tempoList(ij)
                             End If
                         End If
                     Next
                     tempoOff += mt.abst
-                    mt.abst = CType(CDbl(msl) + Math.Floor(tempoOff * (CDbl(stdFps) / (dtime * bpm))), ULong)
+                    mt.abst = CType(tempoFrame + Math.Floor(tempoOff * (stdFps / (dtime * bpm))), ULong)
 
                     mt.msg = sr.ReadByte
                     Select Case mt.msg
@@ -235,12 +221,6 @@ Public Class ExMidi
 
                             If (uppMsg <> &HC0 And uppMsg <> &HD0) Then
                                 mt.data1 = sr.ReadByte
-
-                                If uppMsg = &HB0 And mt.data0 = 126 Then
-                                ElseIf uppMsg = &HE0 Then
-
-                                End If
-
                             End If
                     End Select
 
@@ -359,10 +339,10 @@ Public Class ExMidi
         End Set
     End Property
 
-    Private _Length
+    Private _Length As ULong
     Public ReadOnly Property Length() As ULong
         Get
-            Return CType(_Length, ULong)
+            Return _Length
         End Get
     End Property
 
@@ -421,7 +401,7 @@ Public Class ExMidi
                 ElseIf time > _MidiData(i).Time(_MidiData(i).NowIndex).abst Then
                     For j = _MidiData(i).NowIndex To _MidiData(i).Time.Length - 1
                         If time < _MidiData(i).Time(j).abst Then
-                            _MidiData(i).NowIndex = CInt(j)
+                            _MidiData(i).NowIndex = j
                             Exit For
                         End If
                     Next
