@@ -2,11 +2,11 @@ Imports ExMidi
 
 Public Class Form1
     Private ExMid As ExMidi.ExMidi
-    Private FCng As Boolean = False, BWFps As ULong = 60, BWTime As ULong
+    Private BWFps As ULong = 60, BWTime As ULong
     Private BWLoopFlag As Boolean = False
     Private m_midiLoopS As ULong = Nothing
     Private m_midiLoopE As ULong = Nothing
-    Private TC As Boolean = False
+    Private PlaybackMove As Boolean = False
     Private Sub ExitToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitToolStripMenuItem.Click
         Close()
     End Sub
@@ -37,7 +37,6 @@ Public Class Form1
             Loop
             TrackBar1.Maximum = 0
             Text = "ExMidi"
-            FCng = False
             ExMid.ReadExMidi(ofd.FileName, 60)
             If ExMid.MidiData.Length >= 0 Then
                 TrackBar1.Maximum = ExMid.MidiData.Length - 1
@@ -120,19 +119,19 @@ Public Class Form1
 
     Private Sub bwPlayMidi_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles bwPlayMidi.ProgressChanged
         Label1.Text = BWTime & "/" & ExMid.Length
-        ' TC marks the TrackBar change as coming from playback, so the handler below does not
-        ' treat it as a seek.
-        TC = True
+        ' PlaybackMove marks the TrackBar change as coming from playback, so the handler below
+        ' does not treat it as a seek.
+        PlaybackMove = True
         ' Setting Value above Maximum would throw. Stop sets Maximum to 0, which skips the update.
         If TrackBar1.Maximum >= BWTime Then
             TrackBar1.Value = BWTime
         End If
-        TC = False
+        PlaybackMove = False
     End Sub
 
-    Private Sub HScrollBar1_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBar1.ValueChanged
+    Private Sub TrackBar1_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBar1.ValueChanged
         ' Only a user move reaches here; it seeks by moving BWTime and calling StopExMidi.
-        If TC = False Then
+        If PlaybackMove = False Then
             BWTime = CULng(TrackBar1.Value)
             ExMid.StopExMidi()
         End If
@@ -178,7 +177,7 @@ Public Class Form1
     End Sub
 
     Private Sub trkFps_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles trkFps.Scroll
-        NumericUpDown1.Value = CInt(trkFps.Value)
+        NumericUpDown1.Value = trkFps.Value
         BWFps = Convert.ToUInt64(NumericUpDown1.Value)
     End Sub
 
