@@ -881,13 +881,13 @@ Partial Public Class API
     ''' <returns>テクスチャ オブジェクト</returns>
     Public Shared Function CreateTextureFromBitmap(ByVal pDevice As IDirect3DDevice9, ByVal src As Bitmap) As IDirect3DTexture9
         'テクスチャ化するBitmapの32bit化
-        Dim is32bit As Boolean = True
+        Dim isClone As Boolean = True
         Dim b32 As Bitmap
         ' A source already in Format32bppArgb is used directly and only read. Every other format,
         ' including Format32bppPArgb and indexed formats, is converted by Clone into a new ARGB
         ' bitmap.
         If src.PixelFormat = Imaging.PixelFormat.Format32bppArgb Then
-            is32bit = False  '32bit画像
+            isClone = False  '32bit画像
             b32 = src
         Else
             ' Clone gives a separate bitmap that this method owns and must dispose.
@@ -936,7 +936,7 @@ Partial Public Class API
                         ' image the stride is 1200; with a 512-wide texture whose pitch is, say,
                         ' 2048, each of the 200 rows copies 1200 bytes to pBits + 2048*y. The base
                         ' addresses are taken as Int64 so 64-bit pointers keep all their bits.
-                        CopyMemory(New IntPtr(CType(tr.pBits, IntPtr).ToInt64() + tr.Pitch * y), _
+                        CopyMemory(New IntPtr(tr.pBits.ToInt64() + tr.Pitch * y), _
                           New IntPtr(d.Scan0.ToInt64() + d.Stride * y), _
                           Math.Min(d.Stride, tr.Pitch))
                     Next
@@ -950,10 +950,10 @@ Partial Public Class API
         'メモリの解放
         b32.UnlockBits(d)
         ' UnlockBits runs on every path, including the one where texture creation fails, and it
-        ' has to come before the clone is disposed. is32bit is True only when b32 is the clone
+        ' has to come before the clone is disposed. isClone is True only when b32 is the clone
         ' made above, so a caller's bitmap is never disposed here; a 32bppArgb source is only
         ' unlocked.
-        If is32bit Then
+        If isClone Then
             b32.Dispose()
         End If
         ' The caller owns the returned COM reference. The texture lives in the DEFAULT pool, so it
