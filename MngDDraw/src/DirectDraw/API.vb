@@ -150,14 +150,14 @@ Namespace DirectDraw
 
 				' -16777216 is &HFF000000, so the written value always has alpha 255 and
 				' BackColor's own alpha is ignored.
-				Dim cairo As Integer = -16777216 Or CInt(BackColor.R) << 16 Or CInt(BackColor.G) << 8 Or BackColor.B
+				Dim backCol As Integer = -16777216 Or CInt(BackColor.R) << 16 Or CInt(BackColor.G) << 8 Or BackColor.B
 
 				' Packed the same way as the background, with alpha forced to 255. It is written
 				' only when ChangeColor.A is 255.
 				Dim baseCol As Integer = -16777216 Or CInt(ChangeColor.R) << 16 Or CInt(ChangeColor.G) << 8 Or ChangeColor.B
-				' aux and baseAlp only choose the branch below: equal means ChangeColor is fully
+				' changeAlp and baseAlp only choose the branch below: equal means ChangeColor is fully
 				' opaque.
-				Dim aux As Byte = ChangeColor.A
+				Dim changeAlp As Byte = ChangeColor.A
 				Dim baseAlp As Byte = 255
 				Dim basePtr As IntPtr = bmd.Scan0
 
@@ -172,12 +172,12 @@ Namespace DirectDraw
 						' TransparentAlphaMax = 64, alpha 30 becomes the background, alpha 200
 						' goes to the next branch and alpha 255 is left as it is.
 						If ((pixel >> 24) And &HFF) <= TransparentAlphaMax Then
-							System.Runtime.InteropServices.Marshal.WriteInt32(basePtr, i * 4 + j * bmd.Stride, cairo)
+							System.Runtime.InteropServices.Marshal.WriteInt32(basePtr, i * 4 + j * bmd.Stride, backCol)
 						ElseIf ((pixel >> 24) And &HFF) <> &HFF Then
 							' A fully opaque ChangeColor replaces the whole pixel. Any other
 							' ChangeColor alpha only makes the pixel's own colour opaque. After
 							' the loop no pixel of dest has alpha below 255.
-							If aux = baseAlp Then
+							If changeAlp = baseAlp Then
 								System.Runtime.InteropServices.Marshal.WriteInt32(basePtr, i * 4 + j * bmd.Stride, baseCol)
 							Else
 								' Offset + 3 is the alpha byte in B, G, R, A order. Only alpha is
@@ -204,7 +204,7 @@ Namespace DirectDraw
 		Public Const DD_ROP_SPACE As Integer = (256 \ 32)
 #End Region
 
-#Region "Dll direct.dll"
+#Region "Dll ddraw.dll"
 
         ''' <summary>
         ''' iid must be the IDirectDraw7 interface id, New Guid(IID_IDirectDraw7), because the
@@ -282,7 +282,7 @@ Namespace DirectDraw
 		'    LPDIRECTDRAWCLIPPER FAR* lplpDDClipper,
 		'    IUnknown FAR* pUnkOuter
 		')
-        <ComVisible(True), Guid("9c59509a-39bd-11d1-8c4a-00c04fd930c5"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> Public Interface IDirectDraw4
+        <ComVisible(True), Guid(IID_IDirectDraw4), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> Public Interface IDirectDraw4
             ''' <summary>
             ''' Calls through an IUnknown-based interface go by vtable slot. These methods must stay
             ''' in exactly this order after the three IUnknown methods, because inserting, removing
@@ -293,22 +293,22 @@ Namespace DirectDraw
             <PreserveSig()> Function CreateClipper(<[In]()> ByVal dwFlags As Integer, <Out()> ByRef lplpDDClipper As IDirectDrawClipper, <[In]()> ByVal pUnkOuter As IntPtr) As DDResult
             '
             ' Public HRESULT CreatePalette(
-            '    DWORD dwFlags,xxcxxco
+            '    DWORD dwFlags,
             '    LPPALETTEENTRY lpDDColorArray,
-            '    LPDIRECTDRAW4FUI* lplpDDPalette,
+            '    LPDIRECTDRAWPALETTE FAR* lplpDDPalette,
             '    IUNKNOWN FAR* pUnkOuter
             ')
             <PreserveSig()> Function CreatePalette(<[In]()> ByVal dwFlags As DDPCAPS, <[In](), Out(), MarshalAs(UnmanagedType.LPArray)> ByVal lpDDColorArray As PALETTEENTRY(), ByRef lplpDDPalette As IDirectDrawPalette, <[In]()> ByVal pUnkOuter As IntPtr) As DDResult
             'Public HRESULT CreateSurface(
             '    LPDDSURFACEDESC2 lpDDSurfaceDesc2,
-            '    LPDIRECTDRAWSURFACE7xxxxx* lplpDDSurface,
+            '    LPDIRECTDRAWSURFACE7* lplpDDSurface,
             '    IUnknown FAR* pUnkOuter
             ')
             <PreserveSig()> Function CreateSurface(<[In]()> ByRef lpDDSurfaceDesc2 As DDSURFACEDESC2, <Out()> ByRef lplpDDSurface As IDirectDrawSurface4, <[In]()> ByVal pUnkOuter As IntPtr) As DDResult
             '
             'public HRESULT DuplicateSurface(
-            '    LPDIRECTDRAWSURFCE7xxxx lpDDSurface,
-            '    LPDIRECTDRAWSURFACE7xxxx* lplpDupDDSurface
+            '    LPDIRECTDRAWSURFACE7 lpDDSurface,
+            '    LPDIRECTDRAWSURFACE7* lplpDupDDSurface
             ')
             <PreserveSig()> Function DuplicateSurface(ByVal lpDDSurface As IDirectDrawSurface4, ByRef lplpDupDDSurface As IDirectDrawSurface4) As DDResult
 
@@ -365,7 +365,7 @@ Namespace DirectDraw
         ''' The same slot-order rule applies as for IDirectDraw4. The two mode-test methods at the
         ''' end exist only on this version.
         ''' </summary>
-        <ComVisible(True), Guid("15e65ec0-3b9c-11d2-b92f-00609797ea5b"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> Public Interface IDirectDraw7
+        <ComVisible(True), Guid(IID_IDirectDraw7), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> Public Interface IDirectDraw7
             <PreserveSig()> Function Compact() As DDResult
 
             'public HRESULT CreateClipper(
@@ -377,22 +377,22 @@ Namespace DirectDraw
 
             '
             ' Public HRESULT CreatePalette(
-            '    DWORD dwFlags,xxcxxco
+            '    DWORD dwFlags,
             '    LPPALETTEENTRY lpDDColorArray,
-            '    LPDIRECTDRAW4FUI* lplpDDPalette,
+            '    LPDIRECTDRAWPALETTE FAR* lplpDDPalette,
             '    IUNKNOWN FAR* pUnkOuter
             ')
             <PreserveSig()> Function CreatePalette(<[In](), MarshalAs(UnmanagedType.I4)> ByVal dwFlags As DDPCAPS, <MarshalAs(UnmanagedType.LPArray)> ByVal lpDDColorArray As PALETTEENTRY(), <Out(), MarshalAs(UnmanagedType.Interface)> ByRef lplpDDPalette As IDirectDrawPalette, <[In]()> ByVal pUnkOuter As IntPtr) As DDResult
             'Public HRESULT CreateSurface(
             '    LPDDSURFACEDESC2 lpDDSurfaceDesc2,
-            '    LPDIRECTDRAWSURFACE7xxxxx* lplpDDSurface,
+            '    LPDIRECTDRAWSURFACE7* lplpDDSurface,
             '    IUnknown FAR* pUnkOuter
             ')
             <PreserveSig()> Function CreateSurface(<[In](), MarshalAs(UnmanagedType.Struct)> ByRef lpDDSurfaceDesc2 As DDSURFACEDESC2, <Out(), MarshalAs(UnmanagedType.Interface)> ByRef lplpDDSurface As IDirectDrawSurface7, <[In]()> ByVal pUnkOuter As IntPtr) As DDResult
 
             'public HRESULT DuplicateSurface(
-            '    LPDIRECTDRAWSURFCE7xxxx lpDDSurface,
-            '    LPDIRECTDRAWSURFACE7xxxx* lplpDupDDSurface
+            '    LPDIRECTDRAWSURFACE7 lpDDSurface,
+            '    LPDIRECTDRAWSURFACE7* lplpDupDDSurface
             ')
             <PreserveSig()> Function DuplicateSurface(ByVal lpDDSurface As IDirectDrawSurface7, ByRef lplpDupDDSurface As IDirectDrawSurface7) As DDResult
 
@@ -448,7 +448,7 @@ Namespace DirectDraw
 		''' Slot order must match the native clipper vtable. A clipper given a window through
 		''' SetHWnd clips to that window's visible area.
 		''' </summary>
-		<ComVisible(True), Guid("6C14DB85-A733-11CE-A521-0020AF0BE560"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> Public Interface IDirectDrawClipper
+		<ComVisible(True), Guid(IID_IDirectDrawClipper), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> Public Interface IDirectDrawClipper
 			<PreserveSig()> Function GetClipList(ByRef lpRect As WinAPI.RECT, ByRef lpClipList As WinAPI.RGNDATA, ByRef lpdwSize As Integer) As DDResult
 			<PreserveSig()> Function GetHWnd(ByRef lphWnd As IntPtr) As DDResult
 			<PreserveSig()> Function Initialize(ByVal lpDD As IDirectDraw7, ByVal dwFlags As Integer) As DDResult
@@ -459,14 +459,14 @@ Namespace DirectDraw
 #End Region
 
 #Region "IDirectDrawColorControl"
-		<ComVisible(True), Guid("4B9F0EE0-0D7E-11D0-9B06-00A0C903A3B8"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> Public Interface IDirectDrawColorControl
+		<ComVisible(True), Guid(IID_IDirectDrawColorControl), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> Public Interface IDirectDrawColorControl
 			<PreserveSig()> Function GetColorControls(ByRef lpColorControl As DDCOLORCONTROL) As DDResult
 			<PreserveSig()> Function SetColorControls(ByRef lpColorControl As DDCOLORCONTROL) As DDResult
 		End Interface
 #End Region
 
 #Region "IDirectDrawGammaControl"
-		<ComVisible(True), Guid("69C11C3E-B46B-11D1-AD7A-00C04FC29B4E"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> Public Interface IDirectDrawGammaControl
+		<ComVisible(True), Guid(IID_IDirectDrawGammaControl), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> Public Interface IDirectDrawGammaControl
 			<PreserveSig()> Function GetGammaRamp(ByVal dwFlags As Integer, ByRef lpRampData As DDGAMMARAMP) As DDResult
 			<PreserveSig()> Function SetGammaRamp(ByVal dwFlags As Integer, ByRef lpRampData As DDGAMMARAMP) As DDResult
 		End Interface
@@ -476,7 +476,7 @@ Namespace DirectDraw
 		''' <summary>
 		''' Slot order must match the native palette vtable.
 		''' </summary>
-		<ComVisible(True), Guid("6c14db84-a733-11ce-a521-0020af0be560"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> Public Interface IDirectDrawPalette
+		<ComVisible(True), Guid(IID_IDirectDrawPalette), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> Public Interface IDirectDrawPalette
 			<PreserveSig()> Function GetCaps(ByRef lpdwCaps As DDPCAPS) As DDResult
 			''' <summary>
 			''' lpEntries must hold at least dwNumEntries elements. The native side fills them from
@@ -493,13 +493,13 @@ Namespace DirectDraw
 		End Interface
 #End Region
 
-#Region "IDirectDrwaSurface4"
+#Region "IDirectDrawSurface4"
         ''' <summary>
         ''' Slot order must match the native surface vtable, ending at ChangeUniquenessValue. Every
         ''' successful Lock or GetDC must be matched by Unlock or ReleaseDC on the same surface
         ''' before it is flipped or used as a blit source or target.
         ''' </summary>
-        <ComVisible(True), Guid("0B2B8630-AD35-11D0-8EA6-00609797EA5B"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> Public Interface IDirectDrawSurface4
+        <ComVisible(True), Guid(IID_IDirectDrawSurface4), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> Public Interface IDirectDrawSurface4
             <PreserveSig()> Function AddAttachedSurface(ByVal lpDDSAttachedSurface As IDirectDrawSurface4) As DDResult
             'public HRESULT AddOverlayDirtyRect (
             '    LPRECT lpRect
@@ -508,7 +508,7 @@ Namespace DirectDraw
 
             'public HRESULT Blt(
             '    LPRECT lpDestRect,
-            '    LPDIRECTDRAWSURFACE7xxxxx lpDDSrcSurface,
+            '    LPDIRECTDRAWSURFACE7 lpDDSrcSurface,
             '    LPRECT lpSrcRect,
             '    DWORD dwFlags,
             '    LPDDBLTFX lpDDBltFX
@@ -525,14 +525,14 @@ Namespace DirectDraw
             'public HRESULT BltFast (
             '    DWORD dwX,
             '    DWORD dwY,
-            '    LPDIRECDTRAWSURFACE7 lpDDSrcSurfCe,
+            '    LPDIRECTDRAWSURFACE7 lpDDSrcSurface,
             '    LPRECT lpSrcRect,
             '    DWORD dwTrans)
             <PreserveSig()> Function BltFast(ByVal dwX As Integer, ByVal dwY As Integer, ByVal lpDDSrcSurface As IDirectDrawSurface4, ByRef lpSrcRect As WinAPI.RECT, ByVal dwTrans As DDBLTFAST) As DDResult
 
             'public HRESULT DeleteAttachedSurface (
             '    DWORD dwFlags,
-            '    LPDIRECTDRAWSURFACE7xxxxxx lpDDSAttachedSurface
+            '    LPDIRECTDRAWSURFACE7 lpDDSAttachedSurface
             ')
             <PreserveSig()> Function DeleteAttachedSurface(ByVal dwFlags As Integer, ByVal lpDDSAttachedSurface As IDirectDrawSurface4) As DDResult
 
@@ -550,14 +550,14 @@ Namespace DirectDraw
             <PreserveSig()> Function EnumOverlayZOrders(ByVal dwFlags As Integer, ByVal lpContext As IntPtr, <MarshalAs(UnmanagedType.FunctionPtr)> ByVal lpfnCallback As dEnumSurfacesCallback4) As DDResult
 
             'public HRESULT Flip (
-            '    LPDIRECTDRAWSURfAcE7xxxx lpDDSurfaceTargetOverride,
+            '    LPDIRECTDRAWSURFACE7 lpDDSurfaceTargetOverride,
             '    DWORD dwFlags
             ')
             <PreserveSig()> Function Flip(ByVal lpDDSurfaceTargetOverride As IDirectDrawSurface4, ByVal dwFlags As DDFLIP) As DDResult
 
             'public HRESULT GetAttachedSurface (
             '    LPDDSCAPS2 lpDDSCaps,
-            '    LPDIRECTDRAWSURFACE7xxxx * lplpDDAttachedSurface
+            '    LPDIRECTDRAWSURFACE7 * lplpDDAttachedSurface
             ')
             <PreserveSig()> Function GetAttachedSurface(ByRef lpDDSCaps As DDSCAPS2struct, ByRef lplpDDAttachedSurface As IDirectDrawSurface4) As DDResult
 
@@ -583,7 +583,7 @@ Namespace DirectDraw
             <PreserveSig()> Function GetColorKey(ByVal dwFlags As DDCKEY, ByRef lpDDColorKey As DDCOLORKEY) As DDResult
 
             'public HRESULT GetDC (
-            '    HDC* lphdC
+            '    HDC* lphDC
             ')
             <PreserveSig()> Function GetDC(ByRef hDC As IntPtr) As DDResult
 
@@ -593,7 +593,7 @@ Namespace DirectDraw
             <PreserveSig()> Function GetFlipStatus(ByVal dwFlags As DDGFS) As DDResult
 
             'public HRESULT GetOverlayPosition (
-            '    LPLONG IplX,
+            '    LPLONG lplX,
             '    LPLONG lplY
             ')
             <PreserveSig()> Function GetOverlayPosition(ByRef lplX As Integer, ByRef lplY As Integer) As DDResult
@@ -609,7 +609,7 @@ Namespace DirectDraw
             <PreserveSig()> Function GetPixelFormat(ByRef lpDDPixelFormat As DDPIXELFORMAT) As DDResult
 
             'public HRESULT GetSurfaceDesc (
-            '    LPDDSURFACEDESC2 1pDDSurfaceDesc
+            '    LPDDSURFACEDESC2 lpDDSurfaceDesc
             ')
             <PreserveSig()> Function GetSurfaceDesc(ByRef lpDDSurfaceDesc As DDSURFACEDESC2) As DDResult
 
@@ -645,7 +645,7 @@ Namespace DirectDraw
 
             'public HRESULT SetColorKey(
             '    DWORD dwFlags,
-            '    LPDDColorKey lpDDColorKey
+            '    LPDDCOLORKEY lpDDColorKey
             ')
             <PreserveSig()> Function SetColorKey(ByVal dwFlags As DDCKEY, ByRef lpDDColorKey As DDCOLORKEY) As DDResult
 
@@ -656,7 +656,7 @@ Namespace DirectDraw
             <PreserveSig()> Function SetOverlayPosition(ByVal lX As Integer, ByVal lY As Integer) As DDResult
 
             'public HRESULT SetPalette (
-            '    LPDIRECTDRAWPALET7E lpDDPalette
+            '    LPDIRECTDRAWPALETTE lpDDPalette
             ');
             <PreserveSig()> Function SetPalette(ByVal lpDDPalette As IDirectDrawPalette) As DDResult
 
@@ -667,10 +667,10 @@ Namespace DirectDraw
 
             'public HRESULT UpdateOverlay(
             '    LPRECT lpSrcRect,
-            '    LPDIRECTDRAWSURFACE7xxxx lpDDDestSurface,
+            '    LPDIRECTDRAWSURFACE7 lpDDDestSurface,
             '    LPRECT lpDestRect,
             '    DWORD dwFlags,
-            '    LPDDOVERLAYFX lpDDoverlayXF
+            '    LPDDOVERLAYFX lpDDOverlayFx
             ')
             <PreserveSig()> Function UpdateOverlay() As Integer
 
@@ -681,7 +681,7 @@ Namespace DirectDraw
 
             'public HRESULT UpdateOverlayZOrder(
             '    DWORD dwFlags,
-            '    LPDIRECTDRAWSURFACE7xxcxxco lpDDSReference
+            '    LPDIRECTDRAWSURFACE7 lpDDSReference
             ')
             <PreserveSig()> Function UpdateOverlayZOrder() As Integer
 
@@ -702,7 +702,7 @@ Namespace DirectDraw
             <PreserveSig()> Function PageUnlock() As Integer
 
             'public HRESULT SetSurfaceDesc(
-            '    LPDDSURFACEDESK lpddsd2,
+            '    LPDDSURFACEDESC2 lpddsd2,
             '    DWORD dwFlags
             ')
             <PreserveSig()> Function SetSurfaceDesc(ByRef lpddsd2 As DDSURFACEDESC2, ByVal dwFlags As Integer) As Integer
@@ -713,7 +713,7 @@ Namespace DirectDraw
             ''' </summary>
             <PreserveSig()> Function SetPrivateData() As Integer
 
-            'public HRESULT GetPrivateDdta (
+            'public HRESULT GetPrivateData (
             '    REFGUID guidTag,
             '    LPVOID lpBuffer,
             '    LPDWORD lpBuffersize
@@ -721,7 +721,8 @@ Namespace DirectDraw
             <PreserveSig()> Function GetPrivateData() As Integer
 
             'public HRESULT FreePrivateData(
-            '    REFGUIDxxxxxxxxxxxxxxxxxxxxx
+            '    REFGUID guidTag
+            ')
 
             <PreserveSig()> Function FreePrivateData() As Integer
 
@@ -740,7 +741,7 @@ Namespace DirectDraw
         ''' Same slot order as IDirectDrawSurface4, using the version 7 types, plus four extra slots
         ''' at the end.
         ''' </summary>
-        <ComVisible(True), Guid("06675a80-3b9b-11d2-b92f-00609797ea5b"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> Public Interface IDirectDrawSurface7
+        <ComVisible(True), Guid(IID_IDirectDrawSurface7), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> Public Interface IDirectDrawSurface7
             <PreserveSig()> Function AddAttachedSurface(ByVal lpDDSAttachedSurface As IDirectDrawSurface7) As DDResult
             'public HRESULT AddOverlayDirtyRect (
             '    LPRECT lpRect
@@ -750,7 +751,7 @@ Namespace DirectDraw
 
             'public HRESULT Blt(
             '    LPRECT lpDestRect,
-            '    LPDIRECTDRAWSURFACE7xxxxx lpDDSrcSurface,
+            '    LPDIRECTDRAWSURFACE7 lpDDSrcSurface,
             '    LPRECT lpSrcRect,
             '    DWORD dwFlags,
             '    LPDDBLTFX lpDDBltFX
@@ -768,7 +769,7 @@ Namespace DirectDraw
             'public HRESULT BltFast (
             '    DWORD dwX,
             '    DWORD dwY,
-            '    LPDIRECDTRAWSURFACE7 lpDDSrcSurfCe,
+            '    LPDIRECTDRAWSURFACE7 lpDDSrcSurface,
             '    LPRECT lpSrcRect,
             '    DWORD dwTrans)
 
@@ -776,7 +777,7 @@ Namespace DirectDraw
 
             'public HRESULT DeleteAttachedSurface (
             '    DWORD dwFlags,
-            '    LPDIRECTDRAWSURFACE7xxxxxx lpDDSAttachedSurface
+            '    LPDIRECTDRAWSURFACE7 lpDDSAttachedSurface
             ')
             <PreserveSig()> Function DeleteAttachedSurface(ByVal dwFlags As Integer, ByVal lpDDSAttachedSurface As IDirectDrawSurface7) As DDResult
 
@@ -794,14 +795,14 @@ Namespace DirectDraw
             <PreserveSig()> Function EnumOverlayZOrders(ByVal dwFlags As Integer, ByVal lpContext As IntPtr, <MarshalAs(UnmanagedType.FunctionPtr)> ByVal lpfnCallback As dEnumSurfacesCallback) As DDResult
 
             'public HRESULT Flip (
-            '    LPDIRECTDRAWSURfAcE7xxxx lpDDSurfaceTargetOverride,
+            '    LPDIRECTDRAWSURFACE7 lpDDSurfaceTargetOverride,
             '    DWORD dwFlags
             ')
             <PreserveSig()> Function Flip(ByVal lpDDSurfaceTargetOverride As IDirectDrawSurface7, ByVal dwFlags As DDFLIP) As DDResult
 
             'public HRESULT GetAttachedSurface (
             '    LPDDSCAPS2 lpDDSCaps,
-            '    LPDIRECTDRAWSURFACE7xxxx * lplpDDAttachedSurface
+            '    LPDIRECTDRAWSURFACE7 * lplpDDAttachedSurface
             ')
             <PreserveSig()> Function GetAttachedSurface(ByRef lpDDSCaps As DDSCAPS2struct, <Out()> ByRef lplpDDAttachedSurface As IDirectDrawSurface7) As DDResult
 
@@ -827,7 +828,7 @@ Namespace DirectDraw
             <PreserveSig()> Function GetColorKey(ByVal dwFlags As DDCKEY, ByRef lpDDColorKey As DDCOLORKEY) As DDResult
 
             'public HRESULT GetDC (
-            '    HDC* lphdC
+            '    HDC* lphDC
             ')
             <PreserveSig()> Function GetDC(ByRef hDC As IntPtr) As DDResult
 
@@ -837,7 +838,7 @@ Namespace DirectDraw
             <PreserveSig()> Function GetFlipStatus(ByVal dwFlags As DDGFS) As DDResult
 
             'public HRESULT GetOverlayPosition (
-            '    LPLONG IplX,
+            '    LPLONG lplX,
             '    LPLONG lplY
             ')
             <PreserveSig()> Function GetOverlayPosition(ByRef lplX As Integer, ByRef lplY As Integer) As DDResult
@@ -853,7 +854,7 @@ Namespace DirectDraw
             <PreserveSig()> Function GetPixelFormat(ByRef lpDDPixelFormat As DDPIXELFORMAT) As DDResult
 
             'public HRESULT GetSurfaceDesc (
-            '    LPDDSURFACEDESC2 1pDDSurfaceDesc
+            '    LPDDSURFACEDESC2 lpDDSurfaceDesc
             ')
             <PreserveSig()> Function GetSurfaceDesc(ByRef lpDDSurfaceDesc As DDSURFACEDESC2) As DDResult
 
@@ -889,7 +890,7 @@ Namespace DirectDraw
 
             'public HRESULT SetColorKey(
             '    DWORD dwFlags,
-            '    LPDDColorKey lpDDColorKey
+            '    LPDDCOLORKEY lpDDColorKey
             ')
             <PreserveSig()> Function SetColorKey(ByVal dwFlags As DDCKEY, ByRef lpDDColorKey As DDCOLORKEY) As DDResult
 
@@ -900,7 +901,7 @@ Namespace DirectDraw
             <PreserveSig()> Function SetOverlayPosition(ByVal lX As Integer, ByVal lY As Integer) As DDResult
 
             'public HRESULT SetPalette (
-            '    LPDIRECTDRAWPALET7E lpDDPalette
+            '    LPDIRECTDRAWPALETTE lpDDPalette
             ');
             <PreserveSig()> Function SetPalette(ByVal lpDDPalette As IDirectDrawPalette) As DDResult
 
@@ -911,10 +912,10 @@ Namespace DirectDraw
 
             'public HRESULT UpdateOverlay(
             '    LPRECT lpSrcRect,
-            '    LPDIRECTDRAWSURFACE7xxxx lpDDDestSurface,
+            '    LPDIRECTDRAWSURFACE7 lpDDDestSurface,
             '    LPRECT lpDestRect,
             '    DWORD dwFlags,
-            '    LPDDOVERLAYFX lpDDoverlayXF
+            '    LPDDOVERLAYFX lpDDOverlayFx
             ')
             <PreserveSig()> Function UpdateOverlay() As Integer
 
@@ -925,7 +926,7 @@ Namespace DirectDraw
 
             'public HRESULT UpdateOverlayZOrder(
             '    DWORD dwFlags,
-            '    LPDIRECTDRAWSURFACE7xxcxxco lpDDSReference
+            '    LPDIRECTDRAWSURFACE7 lpDDSReference
             ')
             <PreserveSig()> Function UpdateOverlayZOrder() As Integer
 
@@ -945,14 +946,14 @@ Namespace DirectDraw
             <PreserveSig()> Function PageUnlock() As Integer
 
             'public HRESULT SetSurfaceDesc(
-            '    LPDDSURFACEDESK lpddsd2,
+            '    LPDDSURFACEDESC2 lpddsd2,
             '    DWORD dwFlags
             ')
             <PreserveSig()> Function SetSurfaceDesc(ByRef lpddsd2 As DDSURFACEDESC2, ByVal dwFlags As Integer) As Integer
 
             <PreserveSig()> Function SetPrivateData() As Integer
 
-            'public HRESULT GetPrivateDdta (
+            'public HRESULT GetPrivateData (
             '    REFGUID guidTag,
             '    LPVOID lpBuffer,
             '    LPDWORD lpBuffersize
@@ -960,7 +961,8 @@ Namespace DirectDraw
             <PreserveSig()> Function GetPrivateData() As Integer
 
             'public HRESULT FreePrivateData(
-            '    REFGUIDxxxxxxxxxxxxxxxxxxxxx
+            '    REFGUID guidTag
+            ')
 
             <PreserveSig()> Function FreePrivateData() As Integer
 
