@@ -63,8 +63,6 @@ Public Class DirectDrawDevice
 
     Public Sub ReleaseMngSurface()
         On Error Resume Next
-        Dim Ok As Boolean = True
-
         If SurfaceListM.Count <> 0 Then
             ' Each list is disposed from an array copy, so the loop is unaffected if Dispose
             ' changes the list.
@@ -77,7 +75,6 @@ Public Class DirectDrawDevice
                 End If
             Next
             SurfaceListM.Clear()
-            Ok = False
         End If
 
         If PaletteListM.Count <> 0 Then
@@ -90,7 +87,6 @@ Public Class DirectDrawDevice
                 End If
             Next
             PaletteListM.Clear()
-            Ok = False
         End If
 
         If ClipperListM.Count <> 0 Then
@@ -103,7 +99,6 @@ Public Class DirectDrawDevice
                 End If
             Next
             ClipperListM.Clear()
-            Ok = False
         End If
 
         If SurfaceList.Count <> 0 Then
@@ -118,7 +113,6 @@ Public Class DirectDrawDevice
                 End If
             Next
             SurfaceList.Clear()
-            Ok = False
         End If
 
         If PaletteList.Count <> 0 Then
@@ -129,7 +123,6 @@ Public Class DirectDrawDevice
                 End If
             Next
             PaletteList.Clear()
-            Ok = False
         End If
         If ClipperList.Count <> 0 Then
             For I = 0 To ClipperList.Count - 1
@@ -139,7 +132,6 @@ Public Class DirectDrawDevice
                 End If
             Next
             ClipperList.Clear()
-            Ok = False
         End If
         PSurface = Nothing
     End Sub
@@ -166,17 +158,17 @@ Public Class DirectDrawDevice
     Public Sub New()
         ' DD receives the interface named by the identifier in the third argument. Any failing
         ' HRESULT is turned into an exception, so no instance is built without a device.
-        MngDDraw.DirectDraw.DirectDrawException.CheckDDHRESULT(DirectDrawCreateEx(New Guid(), DD, New Guid("15e65ec0-3b9c-11d2-b92f-00609797ea5b"), IntPtr.Zero))
+        MngDDraw.DirectDraw.DirectDrawException.CheckDDHRESULT(DirectDrawCreateEx(New Guid(), DD, New Guid(IID_IDirectDraw7), IntPtr.Zero))
     End Sub
 
     Public Sub New(ByRef lpGuid As Guid)
-        MngDDraw.DirectDraw.DirectDrawException.CheckDDHRESULT(DirectDrawCreateEx(lpGuid, DD, New Guid("15e65ec0-3b9c-11d2-b92f-00609797ea5b"), IntPtr.Zero))
+        MngDDraw.DirectDraw.DirectDrawException.CheckDDHRESULT(DirectDrawCreateEx(lpGuid, DD, New Guid(IID_IDirectDraw7), IntPtr.Zero))
     End Sub
 
     Public Sub New(ByVal dwDDCreate As MngDDraw.DirectDraw.DDCREATE)
         ' The flag value itself travels in the pointer-sized identifier argument, not as the
         ' address of a GUID.
-        MngDDraw.DirectDraw.DirectDrawException.CheckDDHRESULT(DirectDrawCreateExPtr(New IntPtr(dwDDCreate), DD, New Guid("15e65ec0-3b9c-11d2-b92f-00609797ea5b"), IntPtr.Zero))
+        MngDDraw.DirectDraw.DirectDrawException.CheckDDHRESULT(DirectDrawCreateExPtr(New IntPtr(dwDDCreate), DD, New Guid(IID_IDirectDraw7), IntPtr.Zero))
     End Sub
 
     Public Sub New(ByVal pointer As IntPtr)
@@ -261,27 +253,27 @@ Public Class DirectDrawDevice
 
     Public Overridable ReadOnly Property GetDisplayModes(ByVal dwFlags As DirectDraw.DDEDM) As List(Of DisplayMode)
         Get
-            Dim dwSize As New DDSURFACEDESCMON2
+            Dim ddsd2 As New DDSURFACEDESCMON2
 
-            dwSize.dwSize = Marshal.SizeOf(dwSize)
+            ddsd2.dwSize = Marshal.SizeOf(ddsd2)
             ' The callback appends to this shared field, so each call starts a new list. Lists
             ' returned by earlier calls are not affected.
             DMode = New List(Of DisplayMode)
-            DirectDrawException.CheckDDHRESULT(DD.EnumDisplayModes(dwFlags, dwSize, IntPtr.Zero, AddressOf cbEnumDisp))
+            DirectDrawException.CheckDDHRESULT(DD.EnumDisplayModes(dwFlags, ddsd2, IntPtr.Zero, AddressOf cbEnumDisp))
             Return DMode
         End Get
     End Property
 
     Public Overridable ReadOnly Property GetDisplayModes() As List(Of DisplayMode)
         Get
-            Dim dwSize As New DDSURFACEDESCMON2
+            Dim ddsd2 As New DDSURFACEDESCMON2
 
-            dwSize.dwSize = Marshal.SizeOf(dwSize)
+            ddsd2.dwSize = Marshal.SizeOf(ddsd2)
             DMode = New List(Of DisplayMode)
             ' Any result other than DD_OK from the refresh-rate pass triggers a second pass with
             ' standard VGA modes. Modes the first pass added stay in the list.
-            If (DD.EnumDisplayModes(MngDDraw.DirectDraw.DDEDM.REFRESHRATES, dwSize, IntPtr.Zero, AddressOf cbEnumDisp) <> MngDDraw.DirectDraw.DDResult.DD_OK) Then
-                DirectDrawException.CheckDDHRESULT(DD.EnumDisplayModes(MngDDraw.DirectDraw.DDEDM.STANDARDVGAMODES, dwSize, IntPtr.Zero, AddressOf cbEnumDisp))
+            If (DD.EnumDisplayModes(MngDDraw.DirectDraw.DDEDM.REFRESHRATES, ddsd2, IntPtr.Zero, AddressOf cbEnumDisp) <> MngDDraw.DirectDraw.DDResult.DD_OK) Then
+                DirectDrawException.CheckDDHRESULT(DD.EnumDisplayModes(MngDDraw.DirectDraw.DDEDM.STANDARDVGAMODES, ddsd2, IntPtr.Zero, AddressOf cbEnumDisp))
             End If
             Return DMode
         End Get
@@ -296,12 +288,12 @@ Public Class DirectDrawDevice
 
     Public Overridable ReadOnly Property GetSurfaces(ByVal dwFlags As DDENUMSURFACES) As List(Of IDirectDrawSurface7)
         Get
-            Dim dwSize As New DDSURFACEDESC2
+            Dim ddsd2 As New DDSURFACEDESC2
 
-            dwSize.dwSize = Marshal.SizeOf(dwSize)
+            ddsd2.dwSize = Marshal.SizeOf(ddsd2)
             SurList = New List(Of IDirectDrawSurface7)
 
-            DirectDrawException.CheckDDHRESULT(DD.EnumSurfaces(dwFlags, dwSize, IntPtr.Zero, AddressOf cbEnumSurface))
+            DirectDrawException.CheckDDHRESULT(DD.EnumSurfaces(dwFlags, ddsd2, IntPtr.Zero, AddressOf cbEnumSurface))
             Return SurList
         End Get
     End Property
@@ -464,32 +456,32 @@ Public Class DirectDrawDevice
             If (.dwFlags And MngDDraw.DirectDraw.DDPF.PALETTEINDEXED8) = MngDDraw.DirectDraw.DDPF.PALETTEINDEXED8 Then
                 Return Get256Index(cColor)
             ElseIf (.dwFlags And MngDDraw.DirectDraw.DDPF.RGB) = MngDDraw.DirectDraw.DDPF.RGB Then
-                Dim bpp, rCount, gCount, bCount, tempR, tempG, tempB, tempR2, tempG2, tempB2 As Integer
-                Dim tempRMask, tempGMask, tempBMask, temp As Integer
+                Dim bpp, rCount, gCount, bCount, tempR, tempG, tempB, rShift, gShift, bShift As Integer
+                Dim tempRMask, tempGMask, tempBMask, bit As Integer
                 bpp = .dwRGBBitCount
                 tempRMask = .dwRBitMask
                 rCount = 0
-                tempR2 = -1
+                rShift = -1
                 tempGMask = .dwGBitMask
                 gCount = 0
-                tempG2 = -1
+                gShift = -1
                 tempBMask = .dwBBitMask
                 bCount = 0
-                tempB2 = -1
+                bShift = -1
                 ' The masks are scanned only over the bits below the display's bit count. For each
                 ' channel, the loop records the lowest set bit as its shift and counts the set
                 ' bits as its width.
-                For temp = 0 To bpp - 1
+                For bit = 0 To bpp - 1
                     If (tempRMask And 1) = 1 Then
-                        If tempR2 = -1 Then tempR2 = temp
+                        If rShift = -1 Then rShift = bit
                         rCount = rCount + 1
                     End If
                     If (tempGMask And 1) = 1 Then
-                        If tempG2 = -1 Then tempG2 = temp
+                        If gShift = -1 Then gShift = bit
                         gCount = gCount + 1
                     End If
                     If (tempBMask And 1) = 1 Then
-                        If tempB2 = -1 Then tempB2 = temp
+                        If bShift = -1 Then bShift = bit
                         bCount = bCount + 1
                     End If
                     tempRMask = tempRMask >> 1
@@ -503,9 +495,9 @@ Public Class DirectDrawDevice
                 tempR = CInt(Math.Pow(2, rCount)) * cColor.R \ 256
                 tempG = CInt(Math.Pow(2, gCount)) * cColor.G \ 256
                 tempB = CInt(Math.Pow(2, bCount)) * cColor.B \ 256
-                tempR = tempR << tempR2
-                tempG = tempG << tempG2
-                tempB = tempB << tempB2
+                tempR = tempR << rShift
+                tempG = tempG << gShift
+                tempB = tempB << bShift
                 Return tempR Or tempG Or tempB
             Else
                 ' Formats that are neither paletted nor RGB get the colour's ARGB value unchanged.
@@ -525,41 +517,41 @@ Public Class DirectDrawDevice
             If (.dwFlags And MngDDraw.DirectDraw.DDPF.PALETTEINDEXED8) = MngDDraw.DirectDraw.DDPF.PALETTEINDEXED8 Then
                 Return Get256Color(intColor)
             ElseIf (.dwFlags And MngDDraw.DirectDraw.DDPF.RGB) = MngDDraw.DirectDraw.DDPF.RGB Then
-                Dim bpp, rCount, gCount, bCount, tempR, tempG, tempB, tempR2, tempG2, tempB2 As Integer
-                Dim tempRMask, tempGMask, tempBMask, temp As Integer
+                Dim bpp, rCount, gCount, bCount, tempR, tempG, tempB, rShift, gShift, bShift As Integer
+                Dim tempRMask, tempGMask, tempBMask, bit As Integer
                 bpp = .dwRGBBitCount
                 tempRMask = .dwRBitMask
                 rCount = 0
-                tempR2 = -1
+                rShift = -1
                 tempGMask = .dwGBitMask
                 gCount = 0
-                tempG2 = -1
+                gShift = -1
                 tempBMask = .dwBBitMask
                 bCount = 0
-                tempB2 = -1
+                bShift = -1
                 tempR = intColor And tempRMask
                 tempG = intColor And tempGMask
                 tempB = intColor And tempBMask
-                For temp = 0 To bpp - 1
+                For bit = 0 To bpp - 1
                     If (tempRMask And 1) = 1 Then
-                        If tempR2 = -1 Then tempR2 = temp
+                        If rShift = -1 Then rShift = bit
                         rCount = rCount + 1
                     End If
                     If (tempGMask And 1) = 1 Then
-                        If tempG2 = -1 Then tempG2 = temp
+                        If gShift = -1 Then gShift = bit
                         gCount = gCount + 1
                     End If
                     If (tempBMask And 1) = 1 Then
-                        If tempB2 = -1 Then tempB2 = temp
+                        If bShift = -1 Then bShift = bit
                         bCount = bCount + 1
                     End If
                     tempRMask = tempRMask >> 1
                     tempGMask = tempGMask >> 1
                     tempBMask = tempBMask >> 1
                 Next
-                tempR = tempR >> tempR2
-                tempG = tempG >> tempG2
-                tempB = tempB >> tempB2
+                tempR = tempR >> rShift
+                tempG = tempG >> gShift
+                tempB = tempB >> bShift
                 ' Channels are widened back to 0–255 by multiplying by 256 and dividing by 2^bits,
                 ' so a round trip can lose low bits. 52006 decodes to red 200, green 100, blue
                 ' 6*256\32 = 48 rather than 50. A full 5-bit channel (31) comes back as 248, never
