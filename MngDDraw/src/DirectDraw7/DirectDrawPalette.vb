@@ -136,7 +136,6 @@ Namespace DirectDraw7
     ''' </summary>
     Default Public Property [Entry](ByVal Index As Integer) As PALETTEENTRY
         Get
-            Dim r As IntPtr = IntPtr.Zero
             Dim PE(0) As PALETTEENTRY
             DirectDrawException.CheckDDHRESULT(Me.DDPal.GetEntries(0, Index, 1, PE))
             Return PE(0)

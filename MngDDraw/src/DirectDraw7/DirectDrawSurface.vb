@@ -618,7 +618,7 @@ Partial Public Class DirectDrawSurface
     End Sub
 
 
-    Public Sub DrawSurfaceTiled(ByVal SurfaceName As DirectDrawSurface, ByVal DstRect As Drawing.Rectangle, ByVal Offset As Drawing.Point, ByVal DrawFlags As DDBLTFAST, Optional ByVal SrcSize As System.Drawing.Size = Nothing, Optional ByVal SrcRectOrg2 As Drawing.Rectangle = Nothing)
+    Public Sub DrawSurfaceTiled(ByVal SurfaceName As DirectDrawSurface, ByVal DstRect As Drawing.Rectangle, ByVal Offset As Drawing.Point, ByVal DrawFlags As DDBLTFAST, Optional ByVal SrcSize As System.Drawing.Size = Nothing, Optional ByVal SrcRectOrg As Drawing.Rectangle = Nothing)
 
         'Проверка SurSize
         With SurfaceName.Size
@@ -628,11 +628,11 @@ Partial Public Class DirectDrawSurface
         End With
 
         'Если здесь сделать SrcRectOrg отвосительным, то при всех Offset будет использован только левый верхний угол, из-за особенности алгоритма отрисовки плиткой
-        If SrcRectOrg2 = Nothing Then SrcRectOrg2 = New Drawing.Rectangle(New Drawing.Point(0, 0), New Drawing.Size(SurfaceName.Width, SurfaceName.Height))
+        If SrcRectOrg = Nothing Then SrcRectOrg = New Drawing.Rectangle(New Drawing.Point(0, 0), New Drawing.Size(SurfaceName.Width, SurfaceName.Height))
 
-        ' The tile size comes from SrcRectOrg2, and the source offset within it is added back only
+        ' The tile size comes from SrcRectOrg, and the source offset within it is added back only
         ' when each piece is drawn.
-        Dim SrcRect As New Drawing.Rectangle(Offset, SrcRectOrg2.Size)
+        Dim SrcRect As New Drawing.Rectangle(Offset, SrcRectOrg.Size)
 
         Dim FillRect As Drawing.Rectangle = DstRect
         Dim SrcTileRect As Drawing.Rectangle = SrcRect
@@ -659,7 +659,6 @@ Partial Public Class DirectDrawSurface
         ' The +1 on each upper bound covers the partial tile at the right and bottom edges.
         For iY As Integer = DstRect.Y \ SrcRect.Height To DstRect.Bottom \ SrcRect.Height + 1
             For iX As Integer = DstRect.X \ SrcRect.Width To DstRect.Right \ SrcRect.Width + 1
-                SrcTileRect = SrcRect
                 Dim TileLocation As Drawing.Rectangle = DstRect
                 TileLocation.Offset(-iX * SrcRect.Width, -iY * SrcRect.Height)
                 ' This is the part of the fill area that falls inside tile (iX, iY), expressed in
@@ -674,7 +673,7 @@ Partial Public Class DirectDrawSurface
                 TileLocation.Offset(Offset)
 
                 If SrcSize = Nothing Then
-                    DrawSurfaceUnscaled(SurfaceName, New Drawing.Rectangle(SrcTileRect.X + SrcRectOrg2.X, SrcTileRect.Y + SrcRectOrg2.Y, SrcTileRect.Width, SrcTileRect.Height), TileLocation.Location, DrawFlags)
+                    DrawSurfaceUnscaled(SurfaceName, New Drawing.Rectangle(SrcTileRect.X + SrcRectOrg.X, SrcTileRect.Y + SrcRectOrg.Y, SrcTileRect.Width, SrcTileRect.Height), TileLocation.Location, DrawFlags)
                 Else
                     Dim Flags As DDBLT
                     If (DrawFlags And DDBLTFAST.SRCCOLORKEY) = DDBLTFAST.SRCCOLORKEY Then Flags = Flags Or DDBLT.KEYSRC
@@ -691,7 +690,7 @@ Partial Public Class DirectDrawSurface
                     DstRect2.Width = CInt(TileLocation.Width * ScaleX)
                     DstRect2.Height = CInt(TileLocation.Height * ScaleY)
 
-                    Dim _SrcTileRect As New WinAPI.RECT(New Drawing.Rectangle(SrcTileRect.X + SrcRectOrg2.X, SrcTileRect.Y + SrcRectOrg2.Y, SrcTileRect.Width, SrcTileRect.Height))
+                    Dim _SrcTileRect As New WinAPI.RECT(New Drawing.Rectangle(SrcTileRect.X + SrcRectOrg.X, SrcTileRect.Y + SrcRectOrg.Y, SrcTileRect.Width, SrcTileRect.Height))
                     Dim _DstRect As New WinAPI.RECT(DstRect2.Location, DstRect2.Size)
 
                     If _DstRect.Top < 0 Then
