@@ -38,7 +38,7 @@ Public Class Form1
             TrackBar1.Maximum = 0
             Text = "ExMidi"
             ExMid.ReadExMidi(ofd.FileName, 60)
-            If ExMid.MidiData.Length >= 0 Then
+            If ExMid.MidiData IsNot Nothing AndAlso ExMid.MidiData.Length >= 0 Then
                 TrackBar1.Maximum = ExMid.MidiData.Length - 1
             End If
             Text = "ExMidi - " & ofd.FileName
